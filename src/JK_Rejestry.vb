@@ -108,6 +108,7 @@ Public Module JK_Rejestry
         Try
             Dim myRegKey As RegistryKey = Oddaj_ParentKeyHive(ParentKeyHive)
             RKey = myRegKey.OpenSubKey(SubKey, True)
+            If RKey.GetValue(ValueName) Is Nothing Then Return False
 
             Dim xx As Object = RKey.GetValueKind(ValueName)
             Return True

@@ -215,8 +215,8 @@ Module Module1
             If Not _Czy_Wersja_Demo_sprawdzono Then
                 JK_UploadFile_WWW("JK_WWW_Rezerwacje", My.Computer, My.User)
                 JK_Licencja_WWW()
-                Ustal_PolaczeniaFirmowa = IIf(_Licencja_Wersja_local.Trim.ToUpper = "DEMO", True, False)
             End If
+            Ustal_PolaczeniaFirmowa = IIf(_Licencja_Wersja_local.Trim.ToUpper = "DEMO", True, False)
 
 
         Catch ex As Exception

@@ -423,7 +423,7 @@ Partial Public Class Zamowienia_Szczegoly
 
     Public Sub New()
         ' Set in the constructor so it is in place before Page_Load calls into GenerujDokumenty.
-        GenerujDokumenty.GarlaTo_WS_Optima = Me
+        GenerujDokumenty._GarlaTo_WS_Optima = Me
     End Sub
 
     Private Sub Zamowienia_Szczegoly_Sorting(sender As Object, e As GridViewSortEventArgs) Handles GridView_Zamowienia_Szczegoly.Sorting

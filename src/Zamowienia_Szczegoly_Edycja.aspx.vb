@@ -173,7 +173,7 @@ Public Class Zamowienia_Szczegoly_Edycja
             Next
 
         Catch ex As Exception
-            _writeFileLOG("BŁĄD => Zamowienia_Szczegoly_Edycja (" & ex.Message & ")", _JKsoft_WS_Optima)
+            _writeFileLOG("BŁĄD => Zamowienia_Szczegoly_Edycja (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
         ' Logout, the flag and the redirect sit after the Try, so they run even when saving fails,
@@ -188,7 +188,7 @@ Public Class Zamowienia_Szczegoly_Edycja
 
     Public Sub New()
         ' This makes the page the log target passed to _writeFileLOG.
-        _JKsoft_WS_Optima = Me
+        _GarlaTo_WS_Optima = Me
     End Sub
 
 
