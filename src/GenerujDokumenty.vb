@@ -422,9 +422,9 @@ Module GenerujDokumenty
                     Dim _Tmp_Pozycje As String = ""
 
                     For Each sRow As System.Web.UI.WebControls.GridViewRow In _DataTable.Rows
-                        ' Grid columns are read by fixed index: 3 code, 1 quantity, 5 unit, 2
-                        ' price, 8 net value, 4 name. Template cells return empty Text.
-                        _Tmp_Pozycje &= vbNewLine & "Kod: " & sRow.Cells(3).Text & "; Ilość zamawiana: " & sRow.Cells(1).Text & "; JM: " & sRow.Cells(5).Text & "; Cena: " & sRow.Cells(2).Text & "; Wartość Netto: " & sRow.Cells(8).Text & "; Nazwa: " & sRow.Cells(4).Text & vbNewLine
+                        ' Grid columns are read by fixed index: 3 code, 1 quantity, 6 unit, 2
+                        ' price, 9 net value, 5 name (4 is Zamiennik). Template cells return empty Text.
+                        _Tmp_Pozycje &= vbNewLine & "Kod: " & sRow.Cells(3).Text & "; Ilość zamawiana: " & sRow.Cells(1).Text & "; JM: " & sRow.Cells(6).Text & "; Cena: " & sRow.Cells(2).Text & "; Wartość Netto: " & sRow.Cells(9).Text & "; Nazwa: " & sRow.Cells(5).Text & vbNewLine
                     Next
                     _Tresc_Email = _Tresc_Email.Replace("@@PozycjeDokumentu@@", _Tmp_Pozycje)
 

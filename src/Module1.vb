@@ -167,7 +167,6 @@ Module Module1
             Dim stmpClient As New System.Net.Mail.SmtpClient
 
             stmpClient.Host = Oddaj_KNF("_smtp_client_Host")
-            stmpClient.UseDefaultCredentials = True
             stmpClient.Credentials = New System.Net.NetworkCredential(Oddaj_KNF("_smtp_client_Credentials_User"), Oddaj_KNF("_smtp_client_Credentials_Pass"))
 
             stmpClient.EnableSsl = False

@@ -217,10 +217,9 @@ Public Class Zamowienia
             GridView_Zamowienia.DataSource = DATATABELA
             GridView_Zamowienia.DataBind()
 
-            ' The position is counted from the end, so adding or removing a trailing button column
-            ' changes which column gets hidden. This runs after DataBind, and RowCommand still
-            ' finds the ID cell by its header text.
-            GridView_Zamowienia.Columns(GridView_Zamowienia.Columns.Count - 3).Visible = False
+            ' The ID column sits before U, and before Z too when the user approves. This runs after
+            ' DataBind, and RowCommand still finds the ID cell by its header text.
+            GridView_Zamowienia.Columns(GridView_Zamowienia.Columns.Count - IIf(Session(Session.SessionID.ToString & "Użytkownik_Zatwierdza") = True, 3, 2)).Visible = False
 
             Session(Session.SessionID.ToString & "Zamowienia_Load") = False
         End If
@@ -370,6 +369,7 @@ Public Class Zamowienia
         End Select
 
         Session(Session.SessionID.ToString & "Zamowienia_Load") = True
+        Response.Redirect("~/Zamowienia.aspx")
 
     End Sub
 

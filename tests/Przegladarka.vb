@@ -7,6 +7,8 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class Przegladarka
     Public Const Adres As String = "http://127.0.0.1:8080/"
+    ''' <summary>The program's culture: decimals with a comma.</summary>
+    Public Shared ReadOnly PL As New Globalization.CultureInfo("pl-PL")
 
     Private ReadOnly klient As HttpClient
     Public Property Html As String = ""
@@ -23,17 +25,19 @@ Public Class Przegladarka
     End Function
 
     ''' <summary>Posts the current form: its fields, then the given ones; a button is given as its name with its value.</summary>
-    Public Function Wyslij(ByVal pola As Dictionary(Of String, String), Optional ByVal eventTarget As String = "") As String
+    Public Function Wyslij(ByVal pola As Dictionary(Of String, String), Optional ByVal eventTarget As String = "", Optional ByVal eventArgument As String = "") As String
         Dim dane = PolaFormularza()
         dane("__EVENTTARGET") = eventTarget
-        dane("__EVENTARGUMENT") = ""
+        dane("__EVENTARGUMENT") = eventArgument
         For Each p In pola
             dane(p.Key) = p.Value
         Next
         Dim akcja As String = Regex.Match(Html, "<form[^>]*action=""([^""]*)""").Groups(1).Value.Replace("&amp;", "&")
         Dim cel As New Uri(New Uri(Url), akcja)
         Dim tresc As String = String.Join("&", dane.Select(Function(p) Web.HttpUtility.UrlEncode(p.Key) & "=" & Web.HttpUtility.UrlEncode(p.Value)))
-        Return Wynik(klient.PostAsync(cel, New StringContent(tresc, Text.Encoding.ASCII, "application/x-www-form-urlencoded")).Result)
+        Dim cialo As New ByteArrayContent(Text.Encoding.ASCII.GetBytes(tresc))
+        cialo.Headers.ContentType = New Headers.MediaTypeHeaderValue("application/x-www-form-urlencoded")
+        Return Wynik(klient.PostAsync(cel, cialo).Result)
     End Function
 
     ''' <summary>Clicks a submit button (input type=submit) found by the end of its name, e.g. "Button_Logowanie".</summary>
@@ -43,6 +47,30 @@ Public Class Przegladarka
         Dim pelna As String = Nazwa(przycisk)
         wszystkie(pelna) = Atrybut(Regex.Match(Html, "<input[^>]*name=""" & Regex.Escape(pelna) & """[^>]*>").Value, "value")
         Return Wyslij(wszystkie)
+    End Function
+
+    ''' <summary>The grid row (tr) that holds the given text.</summary>
+    Public Function Wiersz(ByVal tekst As String) As String
+        Return Regex.Match(Html, "<tr[^>]*>(?:(?!</tr>).)*?" & Regex.Escape(tekst) & ".*?</tr>", RegexOptions.Singleline).Value
+    End Function
+
+    ''' <summary>Clicks the button with the given caption (a grid's ButtonField, e.g. "E") in the row that holds the text: its __doPostBack.</summary>
+    Public Function Kliknij_W_Wierszu(ByVal tekst As String, ByVal napis As String) As String
+        Dim przycisk = Regex.Match(WebUtility.HtmlDecode(Wiersz(tekst)), "value=""" & Regex.Escape(napis) & """ onclick=""javascript:__doPostBack\('([^']*)','([^']*)'\)")
+        If Not przycisk.Success Then Throw New Exception("Brak przycisku " & napis & " w wierszu " & Wiersz(tekst))
+        Return Wyslij(New Dictionary(Of String, String), przycisk.Groups(1).Value, przycisk.Groups(2).Value)
+    End Function
+
+    ''' <summary>Follows a __doPostBack link (a grid's sort header, a link button) whose argument is the given one, e.g. "Sort$Dokument".</summary>
+    Public Function Kliknij_Link(ByVal argument As String) As String
+        Dim link = Regex.Match(WebUtility.HtmlDecode(Html), "__doPostBack\('([^']*)','" & Regex.Escape(argument) & "'\)")
+        If Not link.Success Then Throw New Exception("Brak linku " & argument & " na stronie " & Url)
+        Return Wyslij(New Dictionary(Of String, String), link.Groups(1).Value, argument)
+    End Function
+
+    ''' <summary>The value of the input whose name ends with the given ID.</summary>
+    Public Function Wartosc(ByVal id As String) As String
+        Return Atrybut(Regex.Match(Html, "<input[^>]*name=""" & Regex.Escape(Nazwa(id)) & """[^>]*>").Value, "value")
     End Function
 
     ''' <summary>The full form name of a control whose name ends with the given ID (e.g. "$TextBox_Szukaj").</summary>
