@@ -305,7 +305,8 @@ FROM "CDN"."Kontrahenci" k;
 
 -- The discount CDN.Rabaty gives a podmiot (type 1 = contractor, id) on a goods at a date:
 -- at most one row, the most specific one valid that day (a goods discount, Rab_Typ 2, before
--- a general one, Rab_Typ 1; then the latest Rab_DataOd, then the newest row); no row when none.
+-- a general one, Rab_Typ 1; then the latest Rab_DataOd, then the newest row); a 0 % discount
+-- when none applies.
 --   TypRabatu 0 = percent, RabatCena = the percent;
 --   TypRabatu 1 = fixed price, RabatCena = the price, TypCenyNB 1 net / 2 gross.
 CREATE FUNCTION "CDN"."fnObliczRabat"(p_podmiot_typ integer, p_podmiot_id integer,
@@ -328,6 +329,9 @@ BEGIN
       AND (r."Rab_DataDo" IS NULL OR date_trunc('day', r."Rab_DataDo") >= v_dzien)
     ORDER BY (r."Rab_Typ" = 2) DESC, r."Rab_DataOd" DESC NULLS LAST, r."Rab_RabID" DESC
     LIMIT 1;
+    IF NOT FOUND THEN
+        RETURN QUERY SELECT 0::smallint, 0::numeric(15,2), 1::smallint;
+    END IF;
 END
 $$;
 
