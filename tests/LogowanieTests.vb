@@ -88,4 +88,32 @@ Public Class LogowanieTests
         Assert.EndsWith("/Wylogowano.aspx", p.Url)
         Assert.Contains(IO.File.ReadAllLines(plik), Function(l) l.Contains("BŁĄD => Button_Logowanie_Click (There is no row at position 0.)") AndAlso l.Split(";"c)(1).Trim() >= od)
     End Sub
+
+    <Fact>
+    Public Sub Przyciski_mastera_wedlug_uprawnien_i_powrot()
+        Dim klient As New Przegladarka()
+        klient.Zaloguj("KLIENT", "Klient2026")
+        For Each przycisk In {"Button_Zamowienia", "Button_Rozliczenia", "Button_Profil", "Button_WYLOGUJ"}
+            Assert.Contains("$" & przycisk & """", klient.Html)
+        Next
+        Assert.DoesNotContain("$Button_KNF""", klient.Html)
+        Assert.Matches("<a id=""ctl00_HyperLink_Dystrybutor1"" href=""http://vendor.example"">Northwind Systems</a>", klient.Html)
+        Assert.Matches("Label_Wersja"">\d+\.\d+\.\d+\.\d+<", klient.Html)
+        klient.Kliknij("Button_Rozliczenia")
+        Assert.EndsWith("/Rozliczenia.aspx", klient.Url)
+        klient.Kliknij("Button_Cennik")
+        Assert.EndsWith("/Cennik.aspx", klient.Url)
+
+        Dim handlowiec As New Przegladarka()
+        handlowiec.Zaloguj("HANDLOWIEC", "Hand2026")
+        Assert.DoesNotContain("$Button_KNF""", handlowiec.Html)
+        handlowiec.Kliknij("Button_Dodaj_Kontrahenta")
+        handlowiec.Kliknij("Button_Powrot")
+        Assert.EndsWith("/Cennik.aspx", handlowiec.Url)
+
+        Dim kierownik As New Przegladarka()
+        kierownik.Zaloguj("KIEROWNIK", "Kier2026")
+        kierownik.Kliknij("Button_KNF")
+        Assert.EndsWith("/Knf.aspx", kierownik.Url)
+    End Sub
 End Class
