@@ -18,7 +18,7 @@ stop() {
 if [ "${1:-}" = stop ]; then stop; echo "stopped"; exit 0; fi
 
 wait_port() { for _ in $(seq 1 120); do (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null && return 0; sleep 0.5; done; echo "port $1 did not open"; exit 1; }
-mkdir -p "$run/Log" "$run/Optima" "$run/mail/tmp" "$run/mail/new" "$run/mail/cur" "$run/logs" "$run/nginx"
+mkdir -p "$top/src/Zdjecia" "$run/Log" "$run/Optima" "$run/mail/tmp" "$run/mail/new" "$run/mail/cur" "$run/logs" "$run/nginx"
 chmod 755 "$run"
 
 # Build the web application (src/bin) and the SQL Server stand-in.

@@ -248,6 +248,7 @@ Public Class Knf
         End If
         Session(Session.SessionID.ToString & "Knf_SORT") = e.SortExpression
         Session(Session.SessionID.ToString & "Knf_Load") = True
+        Response.Redirect("~/Knf.aspx")
         Exit Sub
 
 

@@ -180,6 +180,7 @@ Public Class Rozliczenia
         End If
         Session(Session.SessionID.ToString + "Rozliczenia_SORT") = "[" + e.SortExpression.Replace("]", "]]") + "] " & Session(Session.SessionID.ToString + "Rozliczenia_SORT_Kierunek")
         Session(Session.SessionID.ToString + "Rozliczenia_Load") = True
+        Response.Redirect("~/Rozliczenia.aspx")
     End Sub
 
     Protected Sub Button_Odswiez_Click(sender As Object, e As EventArgs) Handles Button_Odswiez.Click
