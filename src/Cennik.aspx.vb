@@ -28,6 +28,7 @@ Public Class Cennik
 
         If Session(Session.SessionID.ToString + "Cennik_Load") = True Then
 
+            TextBox_Szukaj.Text = Session(Session.SessionID.ToString + "Cennik_Towary_Szukaj") & ""
             'Jeżeli zalogowany użytkownik to nie KNF panel Button_Handlowiec widoczny
             If Session(Session.SessionID.ToString + "Button_Handlowiec") And Not (Session(Session.SessionID.ToString + "Button_KNF")) Then
 
@@ -236,7 +237,7 @@ Public Class Cennik
             If IsNothing(Session(Session.SessionID.ToString + "Cennik_PierwszeIlePozycji_ID")) Then Session(Session.SessionID.ToString + "Cennik_PierwszeIlePozycji_ID") = 0
             RadioButtonList1.SelectedIndex = CType(Session(Session.SessionID.ToString + "Cennik_PierwszeIlePozycji_ID"), Integer)
 
-            pom__dt_Towary1 = Pom_Cennik.Oddaj_Cennik(Me, Session(Session.SessionID.ToString + "Cennik_Zerowe"), Session(Session.SessionID.ToString + "Cennik_PierwszeIlePozycji"), Session(Session.SessionID.ToString + "Użytkownik_Magazyny"), Session(Session.SessionID.ToString + "Optima_Kod_Atrybutu_FOTO_DeA_DeAId"), "")
+            Dim pom__dt_Towary1 As DataTable = Pom_Cennik.Oddaj_Cennik(Me, Session(Session.SessionID.ToString + "Cennik_Zerowe"), Session(Session.SessionID.ToString + "Cennik_PierwszeIlePozycji"), Session(Session.SessionID.ToString + "Użytkownik_Magazyny"), Session(Session.SessionID.ToString + "Optima_Kod_Atrybutu_FOTO_DeA_DeAId"), "")
             CheckBox_Pokaz_Zdjecia.Visible = Session(Session.SessionID.ToString + "Zdjecia")
 
             For Each dc As DataColumn In pom__dt_Towary1.Columns
@@ -273,7 +274,7 @@ Public Class Cennik
             GridView1.Columns(GridView1.Columns.Count - 1).Visible = False
 
 
-            pom__dt_Towary2 = Pom_Cennik.Oddaj_Cennik(Me, Session(Session.SessionID.ToString + "Cennik_Zerowe"), Session(Session.SessionID.ToString + "Cennik_PierwszeIlePozycji"), Session(Session.SessionID.ToString + "Użytkownik_Magazyny"), Session(Session.SessionID.ToString + "Optima_Kod_Atrybutu_FOTO_DeA_DeAId"), "0")
+            Dim pom__dt_Towary2 As DataTable = Pom_Cennik.Oddaj_Cennik(Me, Session(Session.SessionID.ToString + "Cennik_Zerowe"), Session(Session.SessionID.ToString + "Cennik_PierwszeIlePozycji"), Session(Session.SessionID.ToString + "Użytkownik_Magazyny"), Session(Session.SessionID.ToString + "Optima_Kod_Atrybutu_FOTO_DeA_DeAId"), "0")
             CheckBox_Pokaz_Zdjecia.Visible = Session(Session.SessionID.ToString + "Zdjecia")
 
             For Each dc As DataColumn In pom__dt_Towary2.Columns

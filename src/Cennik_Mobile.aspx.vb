@@ -267,7 +267,7 @@ Public Class Cennik_Mobile
 
             .CheckBox_Pokaz_Zdjecia.Visible = Session(Session.SessionID.ToString & "Zdjecia")
 
-            pom__dt_Towary1 = Pom_Cennik.Oddaj_Cennik(Me, Session(Session.SessionID.ToString & "Cennik_Zerowe"), Session(Session.SessionID.ToString & "Cennik_PierwszeIlePozycji"), Session(Session.SessionID.ToString & "Użytkownik_Magazyny"), CInt(Session(Session.SessionID.ToString & "Optima_Kod_Atrybutu_FOTO_DeA_DeAId")), "")
+            Dim pom__dt_Towary1 As DataTable = Pom_Cennik.Oddaj_Cennik(Me, Session(Session.SessionID.ToString & "Cennik_Zerowe"), Session(Session.SessionID.ToString & "Cennik_PierwszeIlePozycji"), Session(Session.SessionID.ToString & "Użytkownik_Magazyny"), CInt(Session(Session.SessionID.ToString & "Optima_Kod_Atrybutu_FOTO_DeA_DeAId")), "")
 
             ' Each data column is added to the tile grid. The positions of the price, EAN and name
             ' columns are saved for RowDataBound. All other columns write the same key, so it

@@ -57,7 +57,8 @@ Public Module Pom_Cennik
         Next
         Dim pom_Dostawcy As String = ""
         For Each row As String In Tbl_Cennik_Dostawcy_Zaznaczone
-            pom_Dostawcy = pom_Dostawcy & IIf(pom_Dostawcy.Trim <> "", " , ", "") & Long.Parse(row.Trim).ToString
+            ' The price list pages store each supplier id in single quotes; they are taken off here.
+            pom_Dostawcy = pom_Dostawcy & IIf(pom_Dostawcy.Trim <> "", " , ", "") & Long.Parse(row.Trim.Trim("'"c)).ToString
         Next
 
 

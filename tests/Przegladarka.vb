@@ -1,6 +1,9 @@
 Imports System.Net
 Imports System.Text.RegularExpressions
 
+' The tests share one started program and its module-wide state (settings, filters): they run one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Drives the started program's Web Forms pages over HTTP the way a browser does: one cookie jar
 ''' (the session), the form's fields sent back on every postback, redirects followed.
