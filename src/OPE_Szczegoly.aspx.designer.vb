@@ -1,7 +1,3 @@
-Option Strict On
-Option Explicit On
-
-
 Partial Public Class OPE_Szczegoly
 
     '''<summary>
