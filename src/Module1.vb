@@ -22,8 +22,6 @@ Module Module1
     Public _Licencja_NIP_local As String = ""
     Public _device_info As String = String.Empty
 
-    Public pom__dt_Towary1 As DataTable = Nothing
-    Public pom__dt_Towary2 As DataTable = Nothing
     Public pom__dt_KNF As DataTable = Nothing
 
     Public Tbl_Cennik_Grupy_Zaznaczone As New ArrayList

@@ -38,6 +38,16 @@ Public Class CennikTests
         End Sub
 
         ''' <summary>A CDN.Rabaty row for the contractor: type 2 on one goods, 13 = dedicated goods; typRabatu 0 percent, 1 fixed price (typCeny 1 net, 2 gross).</summary>
+        ''' <summary>K1 with price list 3 and 10 % off goods "-A", K2 with no own prices and a fixed 61,50 gross on it; 10 of "-A" in MAG.</summary>
+        Public Sub Dwaj_Kontrahenci(ByRef k1 As Integer, ByRef k2 As Integer, ByRef twr As Integer)
+            k1 = Kontrahent("K1", 3)
+            k2 = Kontrahent("K2", 0)
+            twr = Towar("-A", 101, 4, 1, {123D, 100D, 85.5D})
+            Stan(twr, 1, 10, 0)
+            Rabat(2, k1, twr, 0, 10)
+            Rabat(2, k2, twr, 1, 61.5D, 2)
+        End Sub
+
         Public Sub Rabat(ByVal typ As Integer, ByVal kontrahent As Integer, ByVal towar As Integer, ByVal typRabatu As Integer, ByVal wartosc As Decimal, Optional ByVal typCeny As Integer = 1)
             Baza.Wykonaj(Baza.Firma, "INSERT INTO CDN.Rabaty (Rab_Typ, Rab_PodmiotTyp, Rab_PodmiotId, Rab_TwrId, Rab_TypRabatu, Rab_Rabat, Rab_Cena, Rab_TypCenyNB) VALUES (@p0, 1, @p1, @p2, @p3, @p4, @p5, @p6)",
                 typ, kontrahent, towar, typRabatu, If(typRabatu = 0, wartosc, 0D), If(typRabatu = 0, 0D, wartosc), typCeny)
@@ -272,12 +282,8 @@ Public Class CennikTests
     <Fact>
     Public Sub Handlowiec_wybiera_kontrahenta_co_zmienia_ceny_i_zamyka_zamowienie()
         Using d As New Dane()
-            Dim k1 As Integer = d.Kontrahent("K1", 3)
-            Dim k2 As Integer = d.Kontrahent("K2", 0)
-            Dim twr As Integer = d.Towar("-A", 101, 4, 1, {123D, 100D, 85.5D})
-            d.Stan(twr, 1, 10, 0)
-            d.Rabat(2, k1, twr, 0, 10)
-            d.Rabat(2, k2, twr, 1, 61.5D, 2)
+            Dim k1, k2, twr As Integer
+            d.Dwaj_Kontrahenci(k1, k2, twr)
             Dim numer As String = "RO/7/" & d.Znak
             Baza.Wykonaj(Baza.Firma, "INSERT INTO CDN.TraNag (TrN_Bufor, TrN_DDfId, TrN_NumerNr, TrN_NumerString, TrN_NumerPelny, TrN_MagZrdId, TrN_PodID) VALUES (1, 1, 7, 'RO/', @p0, 1, @p1)", numer, k1)
             Dim p As New Przegladarka()
@@ -351,12 +357,8 @@ Public Class CennikTests
     <Fact>
     Public Sub Klienci_naraz_widza_kazdy_swoje_ceny()
         Using d As New Dane()
-            Dim k1 As Integer = d.Kontrahent("K1", 3)
-            Dim k2 As Integer = d.Kontrahent("K2", 0)
-            Dim twr As Integer = d.Towar("-A", 101, 4, 1, {123D, 100D, 85.5D})
-            d.Stan(twr, 1, 10, 0)
-            d.Rabat(2, k1, twr, 0, 10)
-            d.Rabat(2, k2, twr, 1, 61.5D, 2)
+            Dim k1, k2, twr As Integer
+            d.Dwaj_Kontrahenci(k1, k2, twr)
             Dim klienci = {d.Operator_("O1", "1", k1), d.Operator_("O2", "1", k2)}.Select(
                 Function(login)
                     Dim p As New Przegladarka()
@@ -433,12 +435,8 @@ Public Class CennikTests
     <Fact>
     Public Sub Cennik_mobilny_handlowca_zmienia_ceny_z_kontrahentem()
         Using d As New Dane()
-            Dim k1 As Integer = d.Kontrahent("K1", 3)
-            Dim k2 As Integer = d.Kontrahent("K2", 0)
-            Dim twr As Integer = d.Towar("-A", 101, 4, 1, {123D, 100D, 85.5D})
-            d.Stan(twr, 1, 10, 0)
-            d.Rabat(2, k1, twr, 0, 10)
-            d.Rabat(2, k2, twr, 1, 61.5D, 2)
+            Dim k1, k2, twr As Integer
+            d.Dwaj_Kontrahenci(k1, k2, twr)
             Dim p = Mobilnie(d.Operator_("H", "2", d.Opiekun))
             Szukaj(p, d.Znak)
             p.Kliknij("Button_Kontrahent_Szukaj", New Dictionary(Of String, String) From {{p.Nazwa("TextBox_Kontrahent_Szukaj"), d.Znak & "K2"}})
