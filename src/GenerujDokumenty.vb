@@ -3,28 +3,31 @@ Imports JK_WWW_Rezerwacje.Module1
 Module GenerujDokumenty
 
 
-    Public OPTApplication As CDNBase.Application
-    Public Login As CDNBase.ILogin
-    Public Sesja As CDNBase.AdoSession
+    ' The ERP objects, and the page that logs, are kept per thread: each request has its own.
+    <ThreadStatic> Public OPTApplication As CDNBase.Application
+    <ThreadStatic> Public Login As CDNBase.ILogin
+    <ThreadStatic> Public Sesja As CDNBase.AdoSession
 
     Dim _Magazyn_ID As Integer = 1
 
-    Dim Faktury As CDNHlmn.DokumentyHaMag
-    Dim Faktura As CDNHlmn.IDokumentHaMag
-    Dim Kontrahenci As CDNBase.ICollection
-    Dim Kontrahent As CDNHeal.IKontrahent
-    Dim FormyPlatnosci As CDNBase.ICollection
+    <ThreadStatic> Dim Faktury As CDNHlmn.DokumentyHaMag
+    <ThreadStatic> Dim Faktura As CDNHlmn.IDokumentHaMag
+    <ThreadStatic> Dim Kontrahenci As CDNBase.ICollection
+    <ThreadStatic> Dim Kontrahent As CDNHeal.IKontrahent
+    <ThreadStatic> Dim FormyPlatnosci As CDNBase.ICollection
 
-    Dim Magazyny As CDNHlmn.Magazyny
-    Dim Magazyn_Zrodlowy As CDNHlmn.IMagazyn
-    Dim Magazyn_Docelowy As CDNHlmn.IMagazyn
+    <ThreadStatic> Dim Magazyny As CDNHlmn.Magazyny
+    <ThreadStatic> Dim Magazyn_Zrodlowy As CDNHlmn.IMagazyn
+    <ThreadStatic> Dim Magazyn_Docelowy As CDNHlmn.IMagazyn
 
     Public writeFileLOG As System.IO.TextWriter
-    Public _GarlaTo_WS_Optima
+    Private ReadOnly writeFileLOG_Blokada As New Object
+    <ThreadStatic> Public _GarlaTo_WS_Optima
     ''' <summary>
-    ''' Opens, appends to and closes the log file on every call. The address is the X-Forwarded-For
-    ''' list with each entry followed by " # " ("a, b" gives "a #  b # "), otherwise REMOTE_ADDR. If
-    ''' the request cannot be read, the address stays empty and the line is still written.
+    ''' Opens, appends to and closes the log file on every call, one call at a time. The address is
+    ''' the X-Forwarded-For list with each entry followed by " # " ("a, b" gives "a #  b # "),
+    ''' otherwise REMOTE_ADDR. If the request cannot be read, the address stays empty and the line is
+    ''' still written.
     ''' </summary>
     Public Sub _writeFileLOG(ByVal _par As String, ByVal form As Object)
         Dim ip As String = ""
@@ -43,11 +46,16 @@ Module GenerujDokumenty
         End Try
         ' LOG_Path is prepended as is, so it must end with a path separator. There is one file per
         ' day, named yyyy_MM_dd.log.
-        writeFileLOG = New System.IO.StreamWriter(My.Settings.LOG_Path & Format(Now(), "yyyy_MM_dd") & ".log".ToString, True)
-        writeFileLOG.WriteLine("")
-        writeFileLOG.WriteLine(ip & " ; " & Format(Now(), "yyyy-MM-dd HH:mm:ss:fff") & " ; " & _par)
-        writeFileLOG.Flush()
-        writeFileLOG.Close()
+        SyncLock writeFileLOG_Blokada
+            writeFileLOG = New System.IO.StreamWriter(My.Settings.LOG_Path & Format(Now(), "yyyy_MM_dd") & ".log".ToString, True)
+            Try
+                writeFileLOG.WriteLine("")
+                writeFileLOG.WriteLine(ip & " ; " & Format(Now(), "yyyy-MM-dd HH:mm:ss:fff") & " ; " & _par)
+                writeFileLOG.Flush()
+            Finally
+                writeFileLOG.Close()
+            End Try
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -195,13 +203,13 @@ Module GenerujDokumenty
     End Sub
 
     ''' <summary>
-    ''' Module-wide and overwritten on every call.
+    ''' Kept per thread and overwritten on every call.
     ''' </summary>
-    Public Atrybut_Zamiennik
+    <ThreadStatic> Public Atrybut_Zamiennik
     ''' <summary>
     ''' Each item must be indexable: (0) quantity, (1) item ID, (2) flag, where only 1 adds the
-    ''' substitute attribute with value TAK. An exception stops the loop and is only logged, so
-    ''' items added before it are still saved by the caller.
+    ''' substitute attribute with value TAK. An exception stops the loop, is logged and thrown on,
+    ''' so the caller saves nothing.
     ''' </summary>
     Sub Dodaj_Pozycje_Faktury(ByVal Faktura As CDNHlmn.IDokumentHaMag, ByVal Pozycje_Dokumentu As ArrayList)
         'Towar(0) <-- ilość towaru
@@ -257,6 +265,7 @@ Module GenerujDokumenty
         Catch ex As Exception
             pom = 0
             _writeFileLOG("BŁĄD => Dodaj_Pozycje_Faktury (" & ex.Message & ")", _GarlaTo_WS_Optima)
+            Throw
 
         End Try
 
@@ -385,7 +394,7 @@ Module GenerujDokumenty
 
     ''' <summary>
     ''' The document is approved and saved before the e-mail is built, so a failure in the mail part
-    ''' leaves it approved.
+    ''' leaves it approved. A failed save sends no e-mail.
     ''' </summary>
     Public Sub Zatwierdz_Dokument(ByVal _Czy_Demo As Boolean, ByVal Numer_Dokumentu As String, ByVal _DO As String, ByVal _DataTable As System.Web.UI.WebControls.GridView, ByVal _Uwagi As String, ByVal _Termin As String)
         Dim pom
@@ -400,7 +409,7 @@ Module GenerujDokumenty
             Faktura = Faktury.Item("TrN_NumerPelny = '" & Replace(Numer_Dokumentu, "'", "''") & "'")
             Faktura.Bufor = 0
 
-            Zapis_Sesji()
+            If Zapis_Sesji().Trim <> "" Then Exit Try
 
             ' Compared case-insensitively, so "true" and "True" both enable mail.
             If Oddaj_KNF("Wysylac_Email").ToUpper = "TRUE" Then

@@ -1,6 +1,6 @@
 <%@ Page Title="Konfiguracja" Language="vb" AutoEventWireup="false" MasterPageFile="~/Site1.Master" CodeBehind="Knf.aspx.vb" Inherits="JK_WWW_Rezerwacje.Knf" %>
 <asp:Content ID="Content2" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
-    <h2><asp:Label ID="Label2" runat="server" Text="Ustawienia programu" /></h2>
+    <h2><asp:Label ID="Label2" runat="server" Text="Ustawienia programu" EnableViewState="false" /></h2>
     <table>
         <tr>
             <td>Magazyn domyślny:</td>

@@ -176,7 +176,8 @@ Public Class Knf
             GridView1.AutoGenerateColumns = False
             GridView1.DataSource = dt_KNF
             GridView1.DataBind()
-            GridView1.Columns(GridView1.Columns.Count - 2).Visible = False
+            ' The ID column before U is hidden; without the salesman flag there are no columns.
+            If GridView1.Columns.Count > 1 Then GridView1.Columns(GridView1.Columns.Count - 2).Visible = False
 
             Session(Session.SessionID.ToString & "Knf_Load") = False
 
@@ -309,14 +310,15 @@ Public Class Knf
             Zapisz_KNF("CheckBox_PokazujTylkoZeZdjeciami", CheckBox_PokazujTylkoZeZdjeciami.Checked, True)
 
 
-            pom__dt_KNF = Tabela_Select_local("*", "WWW_RO_KNF", "", "", "WWW")
+            pom__dt_KNF = If(Tabela_Select_local("*", "WWW_RO_KNF", "", "", "WWW"), pom__dt_KNF)
             Dim dt = Tabela_Select_local("Mag_MagId, Mag_Symbol", "cdn.Magazyny", "Mag_Symbol = '" & Replace(Oddaj_KNF("Symbol_Magazynu"), "'", "''") & "'", "", "Firma")
             If dt.Rows.Count > 0 Then
                 pom_id_mag_domyslny = dt.Rows(0)("Mag_MagId")
             End If
 
         Catch ex As Exception
-
+            ' The settings saved before the failure stay saved; the page says where it stopped.
+            Label2.Text = ex.Message
         End Try
 
     End Sub

@@ -73,6 +73,7 @@ Public Class Kontrahent_Dodaj
         End If
 
 
+        Dim _blad As String = ""
         Try
             Dim kontr As CDNHeal.Kontrahenci
             Dim Kontrahent As CDNHeal.Kontrahent
@@ -102,15 +103,20 @@ Public Class Kontrahent_Dodaj
             ' The account owner is the signed-in user's Optima operator ID.
             Kontrahent.OpiekunID = Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID")
 
-            Zapis_Sesji()
+            _blad = Zapis_Sesji()
 
         Catch ex As Exception
-            ' Errors are only logged here; the user is still redirected to the price list.
-            _writeFileLOG("BŁĄD => Dodaj_Kontrahenta (" + ex.Message + ")", _GarlaTo_WS_Optima)
+            _blad = "BŁĄD => Dodaj_Kontrahenta (" + ex.Message + ")"
+            _writeFileLOG(_blad, _GarlaTo_WS_Optima)
         End Try
 
-        ' Runs after the Try, so logout happens whether saving succeeded or failed.
+        ' Runs after the Try, so logout happens whether saving succeeded or failed; a failure
+        ' stays on the page and says so.
         Wylogowanie()
+        If _blad <> "" Then
+            Label24.Text = _blad
+            Exit Sub
+        End If
 
         ' Raises the price list page's load flag, the same pattern this page uses with its own
         ' flag.

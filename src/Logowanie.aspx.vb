@@ -136,7 +136,7 @@ Partial Public Class Logowanie
                     Session(Session.SessionID.ToString & "Cennik_SORT") = "Twr_Kod"
                     Session(Session.SessionID.ToString & "Cennik_SORT_Kierunek") = "ASC"
 
-                    pom__dt_KNF = Tabela_Select_local("*", "WWW_RO_KNF", "", "", "WWW")
+                    pom__dt_KNF = If(Tabela_Select_local("*", "WWW_RO_KNF", "", "", "WWW"), pom__dt_KNF)
 
                     Dim vDT_Mag As DataTable = Tabela_Select_local("Mag_MagId, Mag_Symbol", "cdn.Magazyny", "Mag_Symbol = '" & Oddaj_KNF("Symbol_Magazynu") & "'", "", "Firma")
                     ' With no matching warehouse symbol, pom_id_mag_domyslny keeps whatever value
@@ -166,8 +166,8 @@ Partial Public Class Logowanie
                     Session(Session.SessionID.ToString & "Optima_Kod_Atrybutu_FOTO_DeA_DeAId") = Tabela_Select_local("DeA_DeAId", "CDN.DefAtrybuty", "(DeA_Kod = '" & Oddaj_KNF("Optima_Kod_Atrybutu_FOTO").Trim & "')", "", "FIRMA").Rows(0).Item("DeA_DeAId")
 
                     ' Set last on purpose: if any lookup above throws, the user still goes to
-                    ' Wylogowano, although the log already says the login was correct and the
-                    ' session values set so far remain.
+                    ' Wylogowano, which clears the session values set so far, although the log
+                    ' already says the login was correct.
                     strona = "~/Cennik.aspx"
 
                 End If
@@ -187,10 +187,13 @@ Partial Public Class Logowanie
 
         Catch ex As Exception
             _writeFileLOG("BŁĄD => Button_Logowanie_Click (" & ex.Message & ")", _GarlaTo_WS_Optima)
+            Session(Session.SessionID.ToString & "_Użytkownik_Zablokowany_Text") = "Błąd logowania!"
+            Session(Session.SessionID.ToString & "_Użytkownik_Zablokowany") = True
         End Try
         ' Redirect sits outside the Try, so every attempt ends here. Any exception, including an
         ' unknown login where Rows(0) of an empty table throws, is logged and leads to the
-        ' logged-out page, because strona changes only at the end of the success path.
+        ' logged-out page, which then shows "Błąd logowania!", because strona changes only at the
+        ' end of the success path.
         Response.Redirect(strona)
 
 

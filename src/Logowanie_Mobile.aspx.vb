@@ -76,7 +76,7 @@ Public Class Logowanie_Mobile
                     _ipadres = Context.Request.ServerVariables("REMOTE_ADDR")
                 Else
                     For Each _adres In _ipadres_dodatkowe.Split(",")
-                        _ipadres = _ipadres & " # "
+                        _ipadres = _ipadres & _adres.Replace("'", "''") & " # "
                     Next
                 End If
             Catch ex As Exception
@@ -137,7 +137,7 @@ Public Class Logowanie_Mobile
                     Session(Session.SessionID.ToString() + "Cennik_SORT") = "Twr_Kod"
                     Session(Session.SessionID.ToString() + "Cennik_SORT_Kierunek") = "ASC"
 
-                    pom__dt_KNF = Tabela_Select_local("*", "WWW_RO_KNF", "", "", "WWW")
+                    pom__dt_KNF = If(Tabela_Select_local("*", "WWW_RO_KNF", "", "", "WWW"), pom__dt_KNF)
                     Dim _dt_mag_domyslny As DataTable = Tabela_Select_local("Mag_MagId, Mag_Symbol", "cdn.Magazyny", "Mag_Symbol = '" & Oddaj_KNF("Symbol_Magazynu") & "'", "", "Firma")
                     If _dt_mag_domyslny.Rows.Count > 0 Then pom_id_mag_domyslny = _dt_mag_domyslny.Rows(0)("Mag_MagId")
 
@@ -178,6 +178,8 @@ Public Class Logowanie_Mobile
         Catch ex As Exception
 
             _writeFileLOG("BŁĄD => Button_Logowanie_Click (" & ex.Message & ")", _GarlaTo_WS_Optima)
+            Session(Session.SessionID.ToString() + "_Użytkownik_Zablokowany_Text") = "Błąd logowania!"
+            Session(Session.SessionID.ToString() + "_Użytkownik_Zablokowany") = True
 
         End Try
 

@@ -115,14 +115,18 @@ Module Module1
 
     Public Sub Zapisz_KNF(ByVal _Par As String, ByVal _Value As String, Optional ByVal _odswiez As Boolean = True)
 
-        If Tabela_WykonajPolecenie_local("update WWW_RO_KNF set WWW_RO_KNF_Wartosc = '" & Replace(_Value, "'", "''") & "' where WWW_RO_KNF_Parametr = '" & Replace(_Par, "'", "''") & "'", "WWW") = 0 Then
+        ' The update gives -1 when it fails and the insert gives 0; a failed save throws.
+        Dim _Zapisano As Integer = Tabela_WykonajPolecenie_local("update WWW_RO_KNF set WWW_RO_KNF_Wartosc = '" & Replace(_Value, "'", "''") & "' where WWW_RO_KNF_Parametr = '" & Replace(_Par, "'", "''") & "'", "WWW")
+        If _Zapisano = 0 Then
             'Insert
-            Tabela_Insert_local("Insert into WWW_RO_KNF (WWW_RO_KNF_Parametr, WWW_RO_KNF_Wartosc) VALUES ('" & Replace(_Par, "'", "''") & "' , '" & Replace(_Value, "'", "''") & "' )", "WWW_RO_KNF_ID", "WWW_RO_KNF", "WWW")
+            _Zapisano = Tabela_Insert_local("Insert into WWW_RO_KNF (WWW_RO_KNF_Parametr, WWW_RO_KNF_Wartosc) VALUES ('" & Replace(_Par, "'", "''") & "' , '" & Replace(_Value, "'", "''") & "' )", "WWW_RO_KNF_ID", "WWW_RO_KNF", "WWW")
             'NIE MA
         End If
+        If _Zapisano <= 0 Then Throw New Exception("BŁĄD => Zapisz_KNF (" & _Par & ")")
 
+        ' A failed read keeps the settings read before.
         If _odswiez Then
-            pom__dt_KNF = Tabela_Select_local("*", "WWW_RO_KNF", "", "", "WWW")
+            pom__dt_KNF = If(Tabela_Select_local("*", "WWW_RO_KNF", "", "", "WWW"), pom__dt_KNF)
         End If
 
 
@@ -188,8 +192,10 @@ Module Module1
                                 ";Initial Catalog=" & My.Settings._Serwer_BazaWWW & ";" &
                                 IIf(My.Settings._Serwer_Integrated_Security, "Integrated Security=True", "user id=" & My.Settings._Serwer_User & ";password=" & My.Settings._Serwer_Haslo).ToString
 
-            Connection_BazaWWW = New SqlConnection(conStr_BazaWWW)
-            Connection_BazaWWW.Open()
+            ' Opened before it is shared, so no other request gets a connection that is still opening.
+            Dim _Polaczenie As New SqlConnection(conStr_BazaWWW)
+            _Polaczenie.Open()
+            Connection_BazaWWW = _Polaczenie
 
         Catch ex As Exception
             GenerujDokumenty._writeFileLOG("BŁĄD => Ustal_PolaczeniaWWW (" & ex.Message & ")", GenerujDokumenty._GarlaTo_WS_Optima)
@@ -229,8 +235,9 @@ Module Module1
                                 ";Initial Catalog=" & My.Settings._Serwer_Baza_KNF & ";" &
                                 IIf(My.Settings._Serwer_Integrated_Security, "Integrated Security=True", "user id=" & My.Settings._Serwer_User & ";password=" & My.Settings._Serwer_Haslo).ToString
 
-            Connection_BazaKNF = New SqlConnection(conStr_BazaKNF)
-            Connection_BazaKNF.Open()
+            Dim _Polaczenie As New SqlConnection(conStr_BazaKNF)
+            _Polaczenie.Open()
+            Connection_BazaKNF = _Polaczenie
 
         Catch ex As Exception
             GenerujDokumenty._writeFileLOG("BŁĄD => Ustal_PolaczeniaKNF (" & ex.Message & ")", GenerujDokumenty._GarlaTo_WS_Optima)
@@ -314,7 +321,10 @@ Module Module1
 
             End Select
 
-            Tabela_Insert_local = Comm.ExecuteScalar
+            ' The connections are module-wide: one command at a time on each.
+            SyncLock Comm.Connection
+                Tabela_Insert_local = Comm.ExecuteScalar
+            End SyncLock
 
         Catch ex As Exception
             GenerujDokumenty._writeFileLOG("BŁĄD => Tabela_Insert (" & ex.Message & ")", GenerujDokumenty._GarlaTo_WS_Optima)
@@ -342,10 +352,12 @@ Module Module1
 
             End Select
 
-            Return Comm.ExecuteNonQuery
+            SyncLock Comm.Connection
+                Return Comm.ExecuteNonQuery
+            End SyncLock
 
         Catch ex As Exception
-            Tabela_WykonajPolecenie_local = 0
+            Tabela_WykonajPolecenie_local = -1
             GenerujDokumenty._writeFileLOG("BŁĄD => Tabela_WykonajPolecenie (" & ex.Message & ")", GenerujDokumenty._GarlaTo_WS_Optima)
         End Try
 
@@ -376,7 +388,9 @@ Module Module1
 
             Dim _wynik As New DataTable
 
-            Comm.Fill(_wynik)
+            SyncLock Comm.SelectCommand.Connection
+                Comm.Fill(_wynik)
+            End SyncLock
 
             Return _wynik
         Catch ex As Exception

@@ -48,7 +48,7 @@ Public Class Towar_Dodaj
             DropDownList_VAT.DataBind()
 
             ' Rows come ordered by DfC_Lp. Only the first seven active definitions get a panel,
-            ' and LP is their position (1 to 7), not the DfC_Lp value.
+            ' and LP is the definition's DfC_Lp, the price number that Save matches.
             Dim Ceny As DataTable = Tabela_Select_local("*", "cdn.defceny", "DfC_Nieaktywna <> 1 or DfC_Nieaktywna  is Null", "DfC_Lp", "FIRMA")
             Dim i As Integer = 0
             For Each wiersz As DataRow In Ceny.Rows
@@ -57,31 +57,31 @@ Public Class Towar_Dodaj
                     Case 1
                         Panel1.Visible = True
                         Label_Cena1.Text = wiersz.Item("DfC_Nazwa")
-                        Label_Cena1.Attributes.Add("LP", 1)
+                        Label_Cena1.Attributes.Add("LP", wiersz.Item("DfC_Lp"))
                     Case 2
                         Panel2.Visible = True
                         Label_Cena2.Text = wiersz.Item("DfC_Nazwa")
-                        Label_Cena2.Attributes.Add("LP", 2)
+                        Label_Cena2.Attributes.Add("LP", wiersz.Item("DfC_Lp"))
                     Case 3
                         Panel3.Visible = True
                         Label_Cena3.Text = wiersz.Item("DfC_Nazwa")
-                        Label_Cena3.Attributes.Add("LP", 3)
+                        Label_Cena3.Attributes.Add("LP", wiersz.Item("DfC_Lp"))
                     Case 4
                         Panel4.Visible = True
                         Label_Cena4.Text = wiersz.Item("DfC_Nazwa")
-                        Label_Cena4.Attributes.Add("LP", 4)
+                        Label_Cena4.Attributes.Add("LP", wiersz.Item("DfC_Lp"))
                     Case 5
                         Panel5.Visible = True
                         Label_Cena5.Text = wiersz.Item("DfC_Nazwa")
-                        Label_Cena5.Attributes.Add("LP", 5)
+                        Label_Cena5.Attributes.Add("LP", wiersz.Item("DfC_Lp"))
                     Case 6
                         Panel6.Visible = True
                         Label_Cena6.Text = wiersz.Item("DfC_Nazwa")
-                        Label_Cena6.Attributes.Add("LP", 6)
+                        Label_Cena6.Attributes.Add("LP", wiersz.Item("DfC_Lp"))
                     Case 7
                         Panel7.Visible = True
                         Label_Cena7.Text = wiersz.Item("DfC_Nazwa")
-                        Label_Cena7.Attributes.Add("LP", 7)
+                        Label_Cena7.Attributes.Add("LP", wiersz.Item("DfC_Lp"))
                 End Select
 
             Next
@@ -103,6 +103,7 @@ Public Class Towar_Dodaj
         End If
 
         CustomValidator1.IsValid = True
+        Dim _blad As String = ""
         Try
             ' The automatic login must run before CreateSession.
             JK_CDN_LogowanieAutomatyczne()
@@ -127,13 +128,13 @@ Public Class Towar_Dodaj
             Towar.FlagaZak = Mid(DropDownList_VAT.SelectedValue, 7, 1)
             Towar.Opis = TextBox_Opis.Text.Trim
 
-            ' Each price is matched to a text box by the LP position stored at load time. Inactive
-            ' prices are skipped, the same filter the load query used.
+            ' Each price is matched to a text box by the LP price number stored at load time.
+            ' Inactive prices are skipped, the same filter the load query used.
             For Each Cena In Towar.Ceny
                 If Cena.Nieaktywna <> 1 Then
                     If Cena.Numer = Label_Cena1.Attributes("LP") Then
-                        ' An empty or non-numeric price makes CDbl throw. The catch logs it and
-                        ' Zapis_Sesji is skipped.
+                        ' An empty or non-numeric price makes CDbl throw. The catch logs it,
+                        ' Zapis_Sesji is skipped and the page shows the error.
                         Cena.Wartosc = CDbl(TextBox_Cena.Text.Replace(".", ","))
                     ElseIf Cena.Numer = Label_Cena2.Attributes("LP") Then
                         Cena.Wartosc = CDbl(TextBox_Cena0.Text.Replace(".", ","))
@@ -151,14 +152,18 @@ Public Class Towar_Dodaj
                 End If
             Next
 
-            Zapis_Sesji()
+            _blad = Zapis_Sesji()
 
         Catch ex As Exception
-
-            _writeFileLOG("BŁĄD => " + "Dodaj_Towar" & " (" & ex.Message & ")", _GarlaTo_WS_Optima)
+            _blad = "BŁĄD => " + "Dodaj_Towar" & " (" & ex.Message & ")"
+            _writeFileLOG(_blad, _GarlaTo_WS_Optima)
         End Try
-        ' Logout runs on both success and failure, before the redirect.
+        ' Logout runs on both success and failure; a failure stays on the page and says so.
         Wylogowanie()
+        If _blad <> "" Then
+            Label24.Text = _blad
+            Exit Sub
+        End If
 
         ' This makes the price list reload its data on arrival.
         Session(Session.SessionID.ToString & "Cennik_Load") = True

@@ -378,20 +378,22 @@ Partial Public Class Zamowienia_Szczegoly
 
         Else
 
-            ' Only the dispatch date and description are written, never the lines. Any failure,
-            ' including a date that cannot be parsed in the current culture, is swallowed, and the
-            ' redirect below still happens.
+            ' Only the dispatch date and description are written, never the lines. A failure,
+            ' such as a date that cannot be parsed in the current culture or an update that
+            ' changes no row, stays on the page and says so.
             Try
                 'DOKUMENT Aktualizujemy tylko Datę Wysłania i Opis, nie ruszamy zawartosci
-                Tabela_WykonajPolecenie_local(
+                If Tabela_WykonajPolecenie_local(
                     "update cdn.TraNag " +
                     "set TrN_DataWys = '" + Format(CType(TextBox_Termin_Rezerwacji.Text, Date), "yyyy-MM-dd") + "' ,  " +
-                    "Trn_Opis = N'" + TextBox_Opis.Text.Replace("'", "''").Replace("""", """""") + "' " +
+                    "Trn_Opis = N'" + TextBox_Opis.Text.Replace("'", "''") + "' " +
                     "where  TrN_NumerPelny = '" & Replace(CStr(Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Numer_Zamowienia")), "'", "''") & "'",
-                    "Firma")
+                    "Firma") <= 0 Then Throw New Exception("nie zapisano")
 
             Catch ex As Exception
                 Dim ii As Object = ""
+                Label24.Text = "BŁĄD => Zamowienia_Szczegoly (" & ex.Message & ")"
+                Exit Sub
             End Try
 
             Dim intCounter As Integer

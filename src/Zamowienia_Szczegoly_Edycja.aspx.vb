@@ -193,6 +193,8 @@ Public Class Zamowienia_Szczegoly_Edycja
 
 
     Protected Sub TextBox_Ilosc_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TextBox_Ilosc.TextChanged
+        ' A cleared or non-numeric box counts as 0, here and in the two handlers below.
+        If Not IsNumeric(TextBox_Ilosc.Text.Replace(".", ",")) Then TextBox_Ilosc.Text = "0"
         ' Amounts are not recalculated while the load flag is still set.
         If Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Edycja_Load") Then
 
@@ -232,6 +234,7 @@ Public Class Zamowienia_Szczegoly_Edycja
     End Sub
 
     Protected Sub TextBox_Cena_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TextBox_Cena.TextChanged
+        If Not IsNumeric(TextBox_Cena.Text.Replace(".", ",")) Then TextBox_Cena.Text = "0"
         If Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Edycja_Load") Then
 
         ElseIf Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Edycja_TrE_TypNB") = 1 Then
@@ -263,6 +266,7 @@ Public Class Zamowienia_Szczegoly_Edycja
     Protected Sub TextBox_Rabat_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TextBox_Rabat.TextChanged
         ' The discount is capped at 99.99 before the amounts are recalculated, so the factor never
         ' goes negative.
+        If Not IsNumeric(TextBox_Rabat.Text.Replace(".", ",")) Then TextBox_Rabat.Text = "0"
         If TextBox_Rabat.Text.Replace(".", ",") > 99.99 Then
             TextBox_Rabat.Text = "99.99"
         End If

@@ -28,6 +28,18 @@ Public Class LogowanieTests
     End Sub
 
     <Fact>
+    Public Sub Logowania_naraz_prowadza_do_cennika()
+        ' Eight at the same moment: their commands on the program's WWW connection take turns.
+        Dim adresy = Enumerable.Range(0, 8).AsParallel().WithDegreeOfParallelism(8).Select(
+            Function(i)
+                Dim p As New Przegladarka()
+                p.Zaloguj("KLIENT", "Klient2026")
+                Return p.Url
+            End Function).ToArray()
+        Assert.All(adresy, Sub(a) Assert.EndsWith("/Cennik.aspx", a))
+    End Sub
+
+    <Fact>
     Public Sub Puste_pola_zatrzymuja_walidatory_w_przegladarce()
         Dim html As String = New Przegladarka().Otworz("Logowanie.aspx")
         Assert.Contains("if (!window.ValidatorOnSubmit()) return false;", html)
@@ -86,6 +98,7 @@ Public Class LogowanieTests
         Dim p As New Przegladarka()
         p.Zaloguj("NIKT_TAKI", "x")
         Assert.EndsWith("/Wylogowano.aspx", p.Url)
+        Assert.Contains("Błąd logowania!", p.Html)
         Assert.Contains(IO.File.ReadAllLines(plik), Function(l) l.Contains("BŁĄD => Button_Logowanie_Click (There is no row at position 0.)") AndAlso l.Split(";"c)(1).Trim() >= od)
     End Sub
 

@@ -52,6 +52,30 @@ Public Class ZamowieniaTests
     End Sub
 
     <Fact>
+    Public Sub Zamowienia_z_cennika_naraz_kazde_zatrzymuje_kontrola_licencji_erp()
+        ' Twelve customers at once, three times: each request keeps its own ERP login and the log takes turns.
+        For runda As Integer = 1 To 3
+            Dim strony = Enumerable.Range(0, 12).Select(
+                Function(i)
+                    Dim p As New Przegladarka()
+                    p.Zaloguj("KLIENT", "Klient2026")
+                    Return p
+                End Function).ToArray()
+            Threading.Tasks.Parallel.ForEach(strony, New Threading.Tasks.ParallelOptions With {.MaxDegreeOfParallelism = 12},
+                Sub(p) p.Kliknij("Button_DodajNowe", New Dictionary(Of String, String) From {{p.Nazwa("txtRow"), "2"}}))
+            Assert.All(strony, Sub(p) Assert.Contains("Nowe zamówienie - HASPError", p.Html))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Blad_pozycji_przerywa_zamowienie_bez_zapisu()
+        Dim kontrahent As Integer = Nowy_Kontrahent()
+        ' The second line's goods do not exist: the error reaches Dodaj_Dokument, which then saves nothing.
+        Assert.Throws(Of IndexOutOfRangeException)(Function() Nowe_Zamowienie(kontrahent, New Object() {1, 1, 0}, New Object() {1, -1, 0}))
+        Assert.Equal(0, CInt(Baza.Wartosc(Baza.Firma, "SELECT COUNT(*) FROM CDN.TraNag WHERE TrN_PodID = @p0", kontrahent)))
+    End Sub
+
+    <Fact>
     Public Sub Zamowienie_za_kontrola_licencji_widac_na_liscie_i_w_szczegolach()
         Dim kontrahent As Integer = Nowy_Kontrahent()
         ' Goods 1 (MLOTEK-500): default price number 2, 34,00 net, VAT 23; goods 5 (MASKA-FFP2): 40,00 net, VAT 8.
@@ -151,11 +175,16 @@ Public Class ZamowieniaTests
         Dim numer As String = Nowe_Zamowienie(kontrahent, New Object() {2, 1, 0}, New Object() {3, 5, 1})
         Dim p = Lista_Zamowien(kontrahent)
         p.Kliknij_W_Wierszu(numer, "E")
-        p.Kliknij("Button_Zapisz", New Dictionary(Of String, String) From {{p.Nazwa("TextBox_Termin_Rezerwacji"), "2027-01-15"}, {p.Nazwa("TextBox_Opis"), "Pilne, odbiór osobisty"}})
+        ' A date the culture cannot read: the page stays and says so, nothing is stored.
+        p.Kliknij("Button_Zapisz", New Dictionary(Of String, String) From {{p.Nazwa("TextBox_Termin_Rezerwacji"), "15.13.2027"}, {p.Nazwa("TextBox_Opis"), "zgubione"}})
+        Assert.EndsWith("/Zamowienia_Szczegoly.aspx", p.Url)
+        Assert.Contains("BŁĄD => Zamowienia_Szczegoly (", p.Html)
+        Assert.Equal(0, CInt(Baza.Wartosc(Baza.Firma, "SELECT COUNT(*) FROM CDN.TraNag WHERE TrN_Opis = 'zgubione'")))
+        p.Kliknij("Button_Zapisz", New Dictionary(Of String, String) From {{p.Nazwa("TextBox_Termin_Rezerwacji"), "2027-01-15"}, {p.Nazwa("TextBox_Opis"), "Pilne, odbiór ""osobisty"""}})
         Assert.EndsWith("/Zamowienia.aspx", p.Url)
         Dim n = Baza.Tabela(Baza.Firma, "SELECT TrN_DataWys, TrN_Opis FROM CDN.TraNag WHERE TrN_NumerPelny = @p0", numer).Rows(0)
         Assert.Equal(New Date(2027, 1, 15), CDate(n("TrN_DataWys")).Date)
-        Assert.Equal("Pilne, odbiór osobisty", n("TrN_Opis"))
+        Assert.Equal("Pilne, odbiór ""osobisty""", n("TrN_Opis"))
 
         p.Kliknij_W_Wierszu(numer, "E")
         p.Kliknij_W_Wierszu("MASKA-FFP2", "U")
@@ -185,6 +214,9 @@ Public Class ZamowieniaTests
         p.Kliknij_W_Wierszu("MLOTEK-500", "E")
         ' Net price 34,00, VAT 23: net = quantity x price x (100 - discount) / 100, gross adds VAT.
         Assert.Equal("102,00 / 23,46 / 125,46", Wpisz(p, "TextBox_Ilosc", "3"))
+        Assert.Equal("91,80 / 21,11 / 112,91", Wpisz(p, "TextBox_Rabat", "10"))
+        ' A cleared box counts as 0 (no discount here), the page does not fail.
+        Assert.Equal("102,00 / 23,46 / 125,46", Wpisz(p, "TextBox_Rabat", ""))
         Assert.Equal("91,80 / 21,11 / 112,91", Wpisz(p, "TextBox_Rabat", "10"))
         p.Kliknij("Button_Zapisz", New Dictionary(Of String, String) From {{p.Nazwa("CheckBox_Zamiennik"), "on"}, {p.Nazwa("TextBox_Opis"), "z atestem"}})
         Assert.EndsWith("/Zamowienia_Szczegoly.aspx", p.Url)
