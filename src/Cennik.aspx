@@ -137,8 +137,8 @@
                 wartość: <asp:Label ID="Label_KoszykKafelki0" runat="server" />
             </div>
             <%-- Column 0 is the tile; the code adds the query's columns after it and hides them.
-                     The +/- handler walks the tile's controls in order: txtRow must be the last
-                     TextBox and come before Label_Cena (an empty price stops the walk). --%>
+                     The +/- handler walks the tile's controls in order: txtRow must come before
+                     Label_Cena (an empty price stops the walk). --%>
             <asp:Panel ID="PanelProduktyKafelki1" runat="server" style="float:left; width:33%;">
                 <asp:GridView ID="GridViewProduktyKafelki1" runat="server" AutoGenerateColumns="false" ShowHeader="false" Width="100%">
                     <Columns>

@@ -477,6 +477,12 @@ Public Class Cennik
 
             Dim Index As Integer = 0
             Index = CType(CType(e.CommandSource, Button).NamingContainer, GridViewRow).RowIndex
+            ' The count is kept under the goods ID (the hidden ID column), so it stays with the goods
+            ' whichever tile shows them after a new search or sort.
+            Dim Towar_ID As String = ""
+            For Each Komorka As DataControlFieldCell In sender.Rows(Index).Cells
+                If Komorka.ContainingField.HeaderText = "ID" Then Towar_ID = Komorka.Text
+            Next
             Dim txtComment As TextBox = Nothing
             Dim txtComment_Label_Ilosc As TextBox = Nothing
             Dim Label_Cena As Label = Nothing
@@ -495,7 +501,7 @@ Public Class Cennik
                     If TypeOf ctrl Is TextBox Then
                         txtComment = CType(ctrl, TextBox)
                         If txtComment.ID = "txtRow" Then
-                            Session(Session.SessionID.ToString + "LastFocus") = txtComment
+                            Session(Session.SessionID.ToString + "LastFocus") = txtComment.ClientID
                             txtComment_Label_Ilosc = txtComment
 
                         End If
@@ -509,18 +515,18 @@ Public Class Cennik
             End Try
 
 
-            If IsNothing(Session(Session.SessionID.ToString + "_Grid_Row_" + sender.ID + CStr(Index))) Then Session(Session.SessionID.ToString + "_Grid_Row_" + sender.ID + CStr(Index)) = 0
+            If IsNothing(Session(Session.SessionID.ToString + "_Grid_Row_" + Towar_ID)) Then Session(Session.SessionID.ToString + "_Grid_Row_" + Towar_ID) = 0
             Select Case e.CommandArgument
                 Case "PLUS"
-                    Session(Session.SessionID.ToString + "_Grid_Row_" + sender.ID + CStr(Index)) += 1
+                    Session(Session.SessionID.ToString + "_Grid_Row_" + Towar_ID) += 1
                     Session("Kafelki_Ilosc") += 1
                     Session("Kafelki_Wartosc") = CDbl(Session("Kafelki_Wartosc").ToString.Replace(".", ",")) + Cena
 
                     txtComment_Label_Ilosc.Text = CDbl(txtComment_Label_Ilosc.Text) + 1
 
                 Case "MINUS"
-                    If CDbl(txtComment.Text) > 0 Then
-                        Session(Session.SessionID.ToString + "_Grid_Row_" + sender.ID + CStr(Index)) -= 1
+                    If CDbl(txtComment_Label_Ilosc.Text) > 0 Then
+                        Session(Session.SessionID.ToString + "_Grid_Row_" + Towar_ID) -= 1
                         Session("Kafelki_Ilosc") -= 1
                         Session("Kafelki_Wartosc") = CDbl(Session("Kafelki_Wartosc").ToString.Replace(".", ",")) - Cena
 
@@ -559,8 +565,8 @@ Public Class Cennik
                         txtComment = CType(ctrl, TextBox)
                         Select Case txtComment.ID
                             Case "txtRow"
-                                If Not IsNothing(Session(Session.SessionID.ToString + "_Grid_Row_" + CType(sender, GridView).ID + CStr(e.Row.RowIndex))) Then
-                                    txtComment.Text = Session(Session.SessionID.ToString + "_Grid_Row_" + CType(sender, GridView).ID + CStr(e.Row.RowIndex))
+                                If Not IsNothing(Session(Session.SessionID.ToString + "_Grid_Row_" + CStr(e.Row.DataItem("ID")))) Then
+                                    txtComment.Text = Session(Session.SessionID.ToString + "_Grid_Row_" + CStr(e.Row.DataItem("ID")))
                                 Else
                                     txtComment.Text = 0
                                 End If
@@ -691,7 +697,9 @@ Public Class Cennik
 
             If TreeView_Grupy.Nodes.Count > 0 Then
                 Tbl_Cennik_Grupy_Zaznaczone = New ArrayList
-                Pom_Cennik_Grupy_Zaznaczone(TreeView_Grupy.Nodes.Item(0))
+                For Each Wezel As TreeNode In TreeView_Grupy.Nodes
+                    Pom_Cennik_Grupy_Zaznaczone(Wezel)
+                Next
                 Session(Session.SessionID.ToString + "Cennik_Grupy_Zaznaczone") = Tbl_Cennik_Grupy_Zaznaczone
             End If
 

@@ -215,7 +215,7 @@ Public Class Cennik_Mobile
             End If
 
 
-            If .CheckBox_Pokaz_Dostawce.Visible Or .CheckBox_Pokaz_Dostawce.Visible Or .CheckBox_Pokaz_Producentow.Visible Then
+            If .CheckBox_Pokaz_Grupy.Visible Or .CheckBox_Pokaz_Dostawce.Visible Or .CheckBox_Pokaz_Producentow.Visible Then
                 .PanelSzukanie2.Visible = True
             Else
                 .PanelSzukanie2.Visible = False
@@ -360,6 +360,10 @@ Public Class Cennik_Mobile
             Dim pom_Button As Button = CType(e.CommandSource, Button)
             Dim pom_GridViewRow As GridViewRow = CType(pom_Button.NamingContainer, GridViewRow)
             pom_Row_Index = pom_GridViewRow.RowIndex
+            Dim pom_Towar_ID As String = ""
+            For Each pom_Komorka As DataControlFieldCell In pom_GridViewRow.Cells
+                If pom_Komorka.ContainingField.HeaderText = "ID" Then pom_Towar_ID = pom_Komorka.Text
+            Next
             Dim pom_TextBox As TextBox = Nothing
             Dim pom_TextBox2 As TextBox = Nothing
             Dim pom_Label_Cena As Label = Nothing
@@ -379,7 +383,7 @@ Public Class Cennik_Mobile
                     If TypeOf c Is TextBox Then
                         pom_TextBox = CType(c, TextBox)
                         If pom_TextBox.ID = "txtRow" Then
-                            Session(Session.SessionID.ToString & "LastFocus") = pom_TextBox
+                            Session(Session.SessionID.ToString & "LastFocus") = pom_TextBox.ClientID
                             pom_TextBox2 = pom_TextBox
                         End If
                     End If
@@ -387,13 +391,12 @@ Public Class Cennik_Mobile
             Catch ex As Exception
             End Try
 
-            ' Basket counts are kept in session under the row index, not the product ID. The same
-            ' count therefore goes to whatever product sits at that position after the next
-            ' rebuild.
-            If IsNothing(Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Row_Index)) Then Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Row_Index) = 0
+            ' Basket counts are kept in session under the product ID (the hidden ID column), so a
+            ' count stays with its product whatever position it has after the next rebuild.
+            If IsNothing(Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Towar_ID)) Then Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Towar_ID) = 0
             Select Case e.CommandArgument
                 Case "PLUS"
-                    Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Row_Index) += 1
+                    Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Towar_ID) += 1
                     Session("Kafelki_Ilosc") = Session("Kafelki_Ilosc") + 1
                     ' The stored total is turned back into a Double by VB's + between a String and
                     ' a number. The dot-to-comma swap (here and on the price label) expects a
@@ -405,8 +408,8 @@ Public Class Cennik_Mobile
                 Case "MINUS"
                     ' Decrements only while the box shows more than zero, so a row cannot go below
                     ' zero.
-                    If CDbl(pom_TextBox.Text) > 0 Then
-                        Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Row_Index) -= 1
+                    If CDbl(pom_TextBox2.Text) > 0 Then
+                        Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Towar_ID) -= 1
                         Session("Kafelki_Ilosc") = Session("Kafelki_Ilosc") - 1
                         Session("Kafelki_Wartosc") = Session("Kafelki_Wartosc").ToString().Replace(".", ",") - pom_Cena
 
@@ -447,10 +450,9 @@ Public Class Cennik_Mobile
                         pom_TextBox = CType(c, TextBox)
                         Select Case pom_TextBox.ID
                             Case "txtRow"
-                                ' Counts are restored by row index, so they match only while the
-                                ' row order is unchanged.
-                                If Not IsNothing(Session(Session.SessionID.ToString & "_Grid_Row_" & e.Row.RowIndex)) Then
-                                    pom_TextBox.Text = Session(Session.SessionID.ToString & "_Grid_Row_" & e.Row.RowIndex)
+                                ' Counts are restored by product ID.
+                                If Not IsNothing(Session(Session.SessionID.ToString & "_Grid_Row_" & CStr(e.Row.DataItem("ID")))) Then
+                                    pom_TextBox.Text = Session(Session.SessionID.ToString & "_Grid_Row_" & CStr(e.Row.DataItem("ID")))
                                 Else
                                     pom_TextBox.Text = 0
                                 End If
@@ -593,7 +595,9 @@ Public Class Cennik_Mobile
         If Me.TreeView_Grupy.Nodes.Count > 0 Then
             Tbl_Cennik_Grupy_Zaznaczone = New ArrayList
 
-            Pom_Cennik_Grupy_Zaznaczone(Me.TreeView_Grupy.Nodes(0))
+            For Each pom_node As TreeNode In Me.TreeView_Grupy.Nodes
+                Pom_Cennik_Grupy_Zaznaczone(pom_node)
+            Next
 
             Session(Session.SessionID.ToString & "Cennik_Grupy_Zaznaczone") = Tbl_Cennik_Grupy_Zaznaczone
         End If

@@ -191,7 +191,7 @@ Public Module Pom_Cennik
                     pom = pom.Replace("Ck,", "")
                     Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("Ck", "min(Ck1.TwC_Wartosc)")
                     pom_Grupy_Optima = pom_Grupy_Optima & " INNER JOIN CDN.TwrCeny AS Ck1 ON CDN.Towary.Twr_TwrId = Ck1.TwC_TwrID INNER JOIN CDN.Kontrahenci ON Ck1.TwC_TwCNumer = CDN.Kontrahenci.Knt_Ceny "
-                    pom_zapytanie_add = pom_zapytanie_add & " Knt_KntID = " & IIf(_form.Session(_form.Session.SessionID.ToString & "Button_Handlowiec"), _form.Session(_form.Session.SessionID.ToString & "Aktualny_Klient_ID"), _form.Session(_form.Session.SessionID.ToString & "Użytkownik_Optima_OperatorID")) & " and "
+                    pom_zapytanie_add = pom_zapytanie_add & " Knt_KntID = " & pom_Knt_ID & " and "
                 Else
                     pom = pom.Replace("Ck,", "")
                     Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("Ck", "min(Cdo2.TwC_Wartosc)")
@@ -342,7 +342,7 @@ Public Module Pom_Cennik
                             ' An arrow goes between photos, never after the last one.
                             If pom_DAB.Rows.Count > 1 And i < pom_DAB.Rows.Count Then
                                 Dim pom_img_iksk As New System.Web.UI.WebControls.Image
-                                pom_img_iksk.ID = "M_" & pom_foto
+                                pom_img_iksk.ID = "S_" & pom_foto
                                 pom_img_iksk.Attributes.Add("style", "height:auto;  width:20px; max-width:20px;   ")
                                 pom_img_iksk.ImageUrl = "Resources\W_Prawo_szare.png"
                                 Kontrolka_Panel.Controls.Add(pom_img_iksk)

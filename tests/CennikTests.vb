@@ -54,8 +54,8 @@ Public Class CennikTests
         End Sub
 
         ''' <summary>A photo (attribute FOTO) of the goods; returns its file name.</summary>
-        Public Function Zdjecie(ByVal towar As Integer, ByVal bajty() As Byte) As String
-            Dim nazwa As String = Znak.ToLower() & "_" & towar
+        Public Function Zdjecie(ByVal towar As Integer, ByVal bajty() As Byte, Optional ByVal nr As String = "") As String
+            Dim nazwa As String = Znak.ToLower() & "_" & towar & nr
             Baza.Wykonaj(Baza.Firma, "INSERT INTO CDN.DaneBinarne (DAB_NazwaPliku, DAB_Wartosc) VALUES (@p0, @p1)", nazwa, bajty)
             Baza.Wykonaj(Baza.Firma, "INSERT INTO CDN.TwrAtrybuty (TwA_TwrId, TwA_DeAId, TwA_DABID) SELECT @p0, 1, DAB_DABID FROM CDN.DaneBinarne WHERE DAB_NazwaPliku = @p1", towar, nazwa)
             Return nazwa
@@ -154,6 +154,7 @@ Public Class CennikTests
             d.Rabat(2, knt, twr, 0, 10)
             d.Rabat(13, knt, twr, 0, 0)
             Dim zdjecie As String = d.Zdjecie(twr, {&HFF, &HD8, 1, 2, 3, &HFF, &HD9})
+            d.Zdjecie(twr, {&HFF, &HD8, 4, &HFF, &HD9}, "_2")
             d.Stan(d.Towar("-B", 101, 4, 1, {123D, 100D, 85.5D}), 1, 3, 0)
             Dim p As New Przegladarka()
             p.Zaloguj(d.Operator_("O", "1", knt, "2,1"), "Klient2026")
@@ -164,6 +165,8 @@ Public Class CennikTests
             Szukaj(p, d.Znak)
             Assert.Equal({"590" & d.Znak & "-A Towar " & d.Znak & "-A | 76,95", "590" & d.Znak & "-B Towar " & d.Znak & "-B | 85,50"}, Kafelki(p))
             Assert.Contains("src=""Zdjecia\" & zdjecie & ".jpg""", p.Html)
+            ' A has two photos: the arrow between them has an id of its own.
+            Assert.Empty(Regex.Matches(p.Html, " id=""([^""]+)""").Cast(Of Match).GroupBy(Function(m) m.Groups(1).Value).Where(Function(g) g.Count() > 1))
 
             p.Kliknij("Button_Lista")
             Assert.DoesNotContain("GridViewProduktyKafelki1", p.Html)
@@ -250,6 +253,9 @@ Public Class CennikTests
                 Obraz(p, "ImageButton_Grupy_Odswiez", Zaznacz(p, "TreeView_Grupy_cs", "[CHEMIA]"))
                 Assert.Equal({d.Znak & "-B"}, Kody(p))
                 Assert.Matches("cs_\d+"" type=""checkbox"" checked=""checked"" /><a[^>]*>\[CHEMIA\]", p.Html)
+                ' CHEMIA is under the second top node; a new search text keeps it.
+                p.Wyslij(New Dictionary(Of String, String) From {{p.Nazwa("TextBox_Szukaj"), d.Znak & "-"}}, p.Nazwa("TextBox_Szukaj"))
+                Assert.Equal({d.Znak & "-B"}, Kody(p))
                 Obraz(p, "ImageButton_Grupy_Zaznacz")
                 Assert.Equal(oba, Kody(p))
                 Assert.Equal(3, Regex.Matches(p.Html, "TreeView_Grupy_cs_\d+"" type=""checkbox"" checked").Count)
@@ -341,6 +347,7 @@ Public Class CennikTests
             Dim twr As Integer = d.Towar("-A", 101, 4, 1, {123D, 100D, 85.5D})
             d.Stan(twr, 1, 10, 0)
             d.Rabat(2, knt, twr, 0, 10)
+            d.Stan(d.Towar("-B", 101, 4, 1, {123D, 100D, 85.5D}), 1, 10, 0)
             Dim p As New Przegladarka()
             p.Zaloguj(d.Operator_("O", "1", knt), "Klient2026")
             Szukaj(p, d.Znak)
@@ -351,6 +358,12 @@ Public Class CennikTests
                 p.Kliknij(krok.Split("|"c)(0))
                 Assert.Equal(krok.Split("|"c)(1), stan())
             Next
+            ' The count stays with its goods when a new search puts other goods on that tile.
+            p.Kliknij("btn2")
+            Szukaj(p, d.Znak & "-B")
+            Assert.Equal("0", Wartosc_Pola(p, "txtRow"))
+            Szukaj(p, d.Znak)
+            Assert.Equal("1", Wartosc_Pola(p, "txtRow"))
         End Using
     End Sub
 
@@ -403,20 +416,25 @@ Public Class CennikTests
             d.Stan(twr, 1, 10, 0)
             d.Rabat(2, knt, twr, 0, 10)
             Dim zdjecie As String = d.Zdjecie(twr, {1, 2, 3})
+            d.Stan(d.Towar("-B", 101, 4, 1, {123D, 100D, 85.5D}), 1, 10, 0)
             Dim login As String = d.Operator_("O", "1", knt)
             zapas.Zaloguj(login, "Klient2026")
             Dim p = Mobilnie(login)
             Szukaj(p, d.Znak)
-            Assert.Equal({"590" & d.Znak & "-A Towar " & d.Znak & "-A | 76,95"}, Kafelki(p))
+            Assert.Equal({"590" & d.Znak & "-A Towar " & d.Znak & "-A | 76,95", "590" & d.Znak & "-B Towar " & d.Znak & "-B | 85,50"}, Kafelki(p))
             Assert.Contains("src=""Zdjecia\" & zdjecie & ".jpg""", p.Html)
             Assert.Equal(d.Znak, Wartosc_Pola(p, "TextBox_Szukaj"))
             p.Kliknij("btn2")
             Assert.Equal("1 76,95", Etykieta(p, "Label_KoszykKafelki") & " " & Etykieta(p, "Label_KoszykKafelki0"))
+            Szukaj(p, d.Znak & "-B")
+            Assert.Equal("0", Wartosc_Pola(p, "txtRow"))
+            Szukaj(p, d.Znak)
+            Assert.Equal("1", Wartosc_Pola(p, "txtRow"))
             Try
                 Obraz(p, "ImageButton_Dostawcy_Odswiez", Zaznacz(p, "CheckBoxList_Dostawcy", "[DOST-CHEM]"))
                 Assert.Empty(Kafelki(p))
                 Obraz(p, "ImageButton_Dostawcy_Odznacz")
-                Assert.Single(Kafelki(p))
+                Assert.Equal(2, Kafelki(p).Length)
             Finally
                 Obraz(zapas, "ImageButton_Dostawcy_Odznacz")
             End Try
@@ -448,6 +466,33 @@ Public Class CennikTests
             Assert.EndsWith("/Towar_Dodaj.aspx", p.Url)
             p.Kliknij("Button_Powrot")
             Assert.EndsWith("/Cennik_Mobile.aspx", p.Url)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Cennik_mobilny_z_samymi_grupami_pokazuje_drzewo()
+        Using d As New Dane()
+            Dim login As String = d.Operator_("O", "1", d.Kontrahent("K", 0))
+            Baza.Wykonaj(Baza.WWW, "UPDATE WWW_RO_KNF SET WWW_RO_KNF_Wartosc = 'False' WHERE WWW_RO_KNF_Parametr IN ('CheckBox_Dostawcy_Mozna', 'CheckBox_Producenci_Mozna')")
+            Try
+                Assert.Contains(">[CHEMIA] Chemia budowlana<", Mobilnie(login).Html)
+            Finally
+                Baza.Wykonaj(Baza.WWW, "UPDATE WWW_RO_KNF SET WWW_RO_KNF_Wartosc = 'True' WHERE WWW_RO_KNF_Parametr IN ('CheckBox_Dostawcy_Mozna', 'CheckBox_Producenci_Mozna')")
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Handlowiec_bez_kontrahentow_widzi_ceny_kontrahenta_swojego_id()
+        Using d As New Dane()
+            ' Nobody is kept by the salesman's Optima id, which is a contractor's with price number 3.
+            Dim knt As Integer = d.Kontrahent("K", 3)
+            d.Stan(d.Towar("-A", 101, 4, 1, {123D, 100D, 85.5D}), 1, 10, 0)
+            Dim p As New Przegladarka()
+            p.Zaloguj(d.Operator_("H", "2", knt), "Klient2026")
+            p.Kliknij("Button_Lista")
+            Szukaj(p, d.Znak)
+            Assert.Equal("85,50", Wiersz(p, "GridView1", d.Znak & "-A")("Cena klienta"))
         End Using
     End Sub
 End Class
