@@ -101,8 +101,8 @@
         <asp:Panel ID="PanelProduktyKafelki" runat="server">
             <asp:Panel ID="PanelProduktyKafelki1" runat="server">
                 <%-- Column 0 is the tile; the code adds the query's columns after it and hides them.
-                     The +/- handler walks the tile's controls in order: txtRow must be the last
-                     TextBox and come before Label_Cena (an empty price stops the walk). --%>
+                     The +/- handler walks the tile's controls in order: txtRow must come before
+                     Label_Cena (an empty price stops the walk). --%>
                 <asp:GridView ID="GridViewProduktyKafelki" runat="server" AutoGenerateColumns="false" ShowHeader="false" Width="100%">
                     <Columns>
                         <asp:TemplateField>
