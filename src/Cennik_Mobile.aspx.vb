@@ -1,4 +1,3 @@
-Imports ADODB.DataTypeEnum
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.DBNull

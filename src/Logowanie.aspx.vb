@@ -1,7 +1,5 @@
 Option Explicit On
 
-Imports Optima_MS = CDN_Optima.Optima_MS
-Imports CDN_Optima
 Imports System.Data
 Imports System.Data.Odbc
 Imports System.Net.Mail

@@ -3,7 +3,6 @@ Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
-Imports WebSecurity
 Imports System.Web.Security
 Imports System.Web.UI
 Imports System.Web.UI.WebControls

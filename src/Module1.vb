@@ -1,6 +1,5 @@
 Imports System.Web
 Imports System.Data.SqlClient
-Imports JK_WWW_Rezerwacje.Uprawnienia
 
 
 Module Module1

@@ -1,4 +1,3 @@
-Imports ADODB
 Imports System.Data.SqlClient
 Imports System.Data
 Imports System.Web.UI.WebControls

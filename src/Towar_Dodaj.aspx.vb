@@ -1,5 +1,4 @@
 Imports CDNTwrb1
-Imports ADODB
 Imports System.Data.OleDb
 Imports System.Data
 Imports CDNBase
