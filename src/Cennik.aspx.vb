@@ -85,7 +85,6 @@ Public Class Cennik
                         Session(Session.SessionID.ToString + "Aktualny_Klient_ID") = ListBox1.SelectedValue
                     End If
                 Catch ex As Exception
-                    Dim aaa = 0
                 End Try
 
                 Panel_Handlowiec.Visible = True
@@ -506,8 +505,6 @@ Public Class Cennik
 
                         End If
 
-                        If txtComment.ID = "btn2" Then
-                        End If
                     End If
                 Next
 
@@ -532,15 +529,12 @@ Public Class Cennik
 
                         txtComment_Label_Ilosc.Text = CDbl(txtComment_Label_Ilosc.Text) - 1
                     End If
-                Case Else
-                    Dim aaa = 0
             End Select
 
             If Session("Kafelki_Ilosc") < 0 Then Session("Kafelki_Ilosc") = 0
             If Session("Kafelki_Wartosc") < 0 Then Session("Kafelki_Wartosc") = 0
 
         Catch ex As Exception
-            Dim aaa = 0
         End Try
         Session(Session.SessionID.ToString + "Cennik_Load") = True
         Response.Redirect("~/Cennik.aspx")
@@ -593,7 +587,6 @@ Public Class Cennik
                 Next
 
             Catch ex As Exception
-                Dim aaa = 0
             End Try
         End If
     End Sub
@@ -737,7 +730,6 @@ Public Class Cennik
             For Each row As GridViewRow In GridViewProduktyKafelki1.Rows
                 Try
                     Dim Komórka_Ilosc As TextBox = row.Cells(0).FindControl("txtRow")
-                    Dim Komórka_Cena As Label = row.Cells(0).FindControl("Label_Cena")
                     Dim Wartosc As Double = CDbl(Komórka_Ilosc.Text)
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
@@ -765,7 +757,6 @@ Public Class Cennik
             For Each row As GridViewRow In GridViewProduktyKafelki2.Rows
                 Try
                     Dim Komórka_Ilosc As TextBox = row.Cells(0).FindControl("txtRow")
-                    Dim Komórka_Cena As Label = row.Cells(0).FindControl("Label_Cena")
                     Dim Wartosc As Double = CDbl(Komórka_Ilosc.Text)
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
@@ -793,7 +784,6 @@ Public Class Cennik
             For Each row As GridViewRow In GridViewProduktyKafelki3.Rows
                 Try
                     Dim Komórka_Ilosc As TextBox = row.Cells(0).FindControl("txtRow")
-                    Dim Komórka_Cena As Label = row.Cells(0).FindControl("Label_Cena")
 
                     Dim Wartosc As Double = CDbl(Komórka_Ilosc.Text)
                     If Wartosc > 0 Then
@@ -895,7 +885,6 @@ Public Class Cennik
             For Each row As GridViewRow In GridViewProduktyKafelki1.Rows
                 Try
                     Dim Komórka_Ilosc As TextBox = row.Cells(0).FindControl("txtRow")
-                    Dim Komórka_Cena As Label = row.Cells(0).FindControl("Label_Cena")
                     Dim Wartosc As Double = CDbl(Komórka_Ilosc.Text)
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
@@ -923,7 +912,6 @@ Public Class Cennik
             For Each row As GridViewRow In GridViewProduktyKafelki2.Rows
                 Try
                     Dim Komórka_Ilosc As TextBox = row.Cells(0).FindControl("txtRow")
-                    Dim Komórka_Cena As Label = row.Cells(0).FindControl("Label_Cena")
                     Dim Wartosc As Double = CDbl(Komórka_Ilosc.Text)
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
@@ -951,7 +939,6 @@ Public Class Cennik
             For Each row As GridViewRow In GridViewProduktyKafelki3.Rows
                 Try
                     Dim Komórka_Ilosc As TextBox = row.Cells(0).FindControl("txtRow")
-                    Dim Komórka_Cena As Label = row.Cells(0).FindControl("Label_Cena")
 
                     Dim Wartosc As Double = CDbl(Komórka_Ilosc.Text)
                     If Wartosc > 0 Then

@@ -285,16 +285,8 @@ Public Class Cennik_Mobile
                 End Select
             Next
 
-            ' Copy takes the schema. The rows are cleared and imported again one by one, so the
-            ' bound table has the same rows as the source.
-            Dim _dt_Towary11 As System.Data.DataTable = pom__dt_Towary1.Copy
-            _dt_Towary11.Rows.Clear()
-            For Each pom_row_Towar11 As DataRow In pom__dt_Towary1.Rows
-                _dt_Towary11.ImportRow(pom_row_Towar11)
-            Next
-
             Me.GridViewProduktyKafelki.AutoGenerateColumns = False
-            Me.GridViewProduktyKafelki.DataSource = _dt_Towary11
+            Me.GridViewProduktyKafelki.DataSource = pom__dt_Towary1
             Me.GridViewProduktyKafelki.DataBind()
             ' Column 0 holds the tile template. The data columns are hidden only after DataBind,
             ' so RowDataBound still reads their cells.

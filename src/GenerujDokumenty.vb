@@ -42,7 +42,6 @@ Module GenerujDokumenty
                 Next
             End If
         Catch ex As Exception
-            Dim pom = 0
         End Try
         ' LOG_Path is prepended as is, so it must end with a path separator. There is one file per
         ' day, named yyyy_MM_dd.log.
@@ -132,7 +131,6 @@ Module GenerujDokumenty
                     ' differs from the declaration order above. Keep this argument order when
                     ' adding modules.
                     Login = OPTApplication.Login(Optima_User, Optima_Haslo, Optima_Firma, KP, KH, KH_P, ST, FA, HA_MAG, SRW, OBR, CRM, ANL, CDN_DET, CDN_BIU, CDN_SRW, CDN_OBD, KB1, KB_P, HA_P, CRM_P)
-                    Dim pom = 0
                     Komunikat_blad = ""
                 Else
                     Login = OPTApplication.Login(Optima_User, Optima_Haslo, Optima_Firma)
@@ -173,12 +171,10 @@ Module GenerujDokumenty
     ''' Returns an empty string on success, otherwise the logged error message.
     ''' </summary>
     Public Function Zapis_Sesji() As String
-        Dim pom
         Zapis_Sesji = ""
         Try
             Sesja.Save()
         Catch ex As Exception
-            pom = 0
             _writeFileLOG("BŁĄD => Zapis_Sesji (" & ex.Message & ")", _GarlaTo_WS_Optima)
             Return "BŁĄD => Zapis_Sesji (" & ex.Message & ")"
         End Try
@@ -190,13 +186,11 @@ Module GenerujDokumenty
     ''' Login is released first. If OPTApplication is already Nothing, the exception is only logged.
     ''' </summary>
     Sub Wylogowanie()
-        Dim pom
         Try
             Login = Nothing
             OPTApplication.UnlockApp()
             OPTApplication = Nothing
         Catch ex As Exception
-            pom = 0
             _writeFileLOG("BŁĄD => Wylogowanie (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
 
@@ -218,7 +212,6 @@ Module GenerujDokumenty
 
         Dim Elementy As CDNBase.ICollection
         Dim Pozycje_Faktury As CDNHlmn.IElementHaMag
-        Dim pom
         Dim pom_obj
 
         '**************************
@@ -263,7 +256,6 @@ Module GenerujDokumenty
             Next
 
         Catch ex As Exception
-            pom = 0
             _writeFileLOG("BŁĄD => Dodaj_Pozycje_Faktury (" & ex.Message & ")", _GarlaTo_WS_Optima)
             Throw
 
@@ -279,7 +271,6 @@ Module GenerujDokumenty
     Public Function Dodaj_Dokument(ByVal _Czy_Demo As Boolean, ByVal Kontrahent_Kod_Optima As String, ByVal Numer_Dokumentu As String, ByVal Pozycje_Dokumentu As ArrayList) As String
 
 
-        Dim pom
         Dim pom_0 As String = Numer_Dokumentu
         Dim _temp As String
 
@@ -353,7 +344,6 @@ Module GenerujDokumenty
             End If
 
         Catch ex As Exception
-            pom = 0
             pom_0 = "BŁĄD => Dodaj_Dokument (" & ex.Message & ")"
             _writeFileLOG("BŁĄD => Dodaj_Dokument (" & ex.Message & ")", _GarlaTo_WS_Optima)
 
@@ -370,7 +360,6 @@ Module GenerujDokumenty
     Public Sub Kasuj_Pozycje(ByVal _Czy_Demo As Boolean, ByVal Numer_Dokumentu As String, ByVal ID_Pozycji As Integer)
 
 
-        Dim pom
 
         Try
             JK_CDN_LogowanieAutomatyczne()
@@ -385,7 +374,6 @@ Module GenerujDokumenty
             Zapis_Sesji()
 
         Catch ex As Exception
-            pom = 0
             _writeFileLOG("BŁĄD => Kasuj_Pozycje (" & ex.Message & ")", _GarlaTo_WS_Optima)
 
         End Try
@@ -397,7 +385,6 @@ Module GenerujDokumenty
     ''' leaves it approved. A failed save sends no e-mail.
     ''' </summary>
     Public Sub Zatwierdz_Dokument(ByVal _Czy_Demo As Boolean, ByVal Numer_Dokumentu As String, ByVal _DO As String, ByVal _DataTable As System.Web.UI.WebControls.GridView, ByVal _Uwagi As String, ByVal _Termin As String)
-        Dim pom
 
 
         Try
@@ -454,7 +441,6 @@ Module GenerujDokumenty
 
 
         Catch ex As Exception
-            pom = 0
             _writeFileLOG("BŁĄD => Zatwierdz_Dokument (" & ex.Message & ")", _GarlaTo_WS_Optima)
 
         End Try
@@ -467,7 +453,6 @@ Module GenerujDokumenty
     ''' </summary>
     Public Sub Kasuj_Dokument(ByVal _Czy_Demo As Boolean, ByVal Numer_Dokumentu As String, ByVal czy_Bufor As Boolean)
 
-        Dim pom
 
         Try
             JK_CDN_LogowanieAutomatyczne()
@@ -483,7 +468,6 @@ Module GenerujDokumenty
             Zapis_Sesji()
 
         Catch ex As Exception
-            pom = 0
             _writeFileLOG("BŁĄD => Kasuj_Dokument (" & ex.Message & ")", _GarlaTo_WS_Optima)
         End Try
         Wylogowanie()

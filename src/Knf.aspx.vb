@@ -55,8 +55,7 @@ Public Class Knf
             CheckBoxList_Dodatkowe_Magazyny.DataBind()
 
             Dim s As String = Oddaj_KNF("Symbol_Magazynow_Dodatkowych")
-            Dim cs As Char() = {","c}
-            Dim items As String() = s.Split(cs)
+            Dim items As String() = s.Split(","c)
 
             For Each it As ListItem In CheckBoxList_Dodatkowe_Magazyny.Items
                 For Each i As String In items
@@ -118,7 +117,6 @@ Public Class Knf
 
             Dim txt_param1 As String = " (case when ParamT_1 = 3 then 'Administrator' when ParamT_1 = 2 then 'Handlowiec' else 'Użytkownik' end ) as Typ, "
             Dim a As String = IIf(Session(Session.SessionID.ToString & "OSO_Archiwalny"), "Param_1 as [Arch],", "") & txt_param1 & " Operator as [Użytkownik], ParamT_4 as  [Imię i nazwisko], ParamT_5 as [Kod - Optima], ParamT_2 as [Email], ParamT_3 as [Telefon], Param_5 as [Wys.email],  ID as [ID]"
-            Dim tab As String = "JK_Operatorzy"
             CheckBox1.Checked = Session(Session.SessionID.ToString & "OSO_Archiwalny")
             Dim sort_kolumna = ""
             If Not IsNothing(Session(Session.SessionID.ToString & "Knf_SORT")) Then
@@ -131,7 +129,7 @@ Public Class Knf
                 End If
             End If
 
-            Dim dt_KNF = Tabela_Select_local(a, tab, IIf(Session(Session.SessionID.ToString & "OSO_Archiwalny"), "", "Param_1=0 and ") & " ParamT_1 = " & 3 - Session(Session.SessionID.ToString & "Knf_Typ_Usera"), (sort_kolumna & " " & sort_kierunek).Trim, "WWW")
+            Dim dt_KNF = Tabela_Select_local(a, "JK_Operatorzy", IIf(Session(Session.SessionID.ToString & "OSO_Archiwalny"), "", "Param_1=0 and ") & " ParamT_1 = " & 3 - Session(Session.SessionID.ToString & "Knf_Typ_Usera"), (sort_kolumna & " " & sort_kierunek).Trim, "WWW")
 
             If Session(Session.SessionID.ToString & "Button_Handlowiec") Then
 

@@ -85,7 +85,6 @@ Partial Public Class Logowanie
                     Next visps
                 End If
             Catch ex As Exception
-                Dim bff As Object = 0
             End Try
 
             'ZAPISUJĘ LOG Z LOGOWANIA

@@ -229,8 +229,6 @@ Public Module Pom_Cennik
         End If
 
         'Utworzenie zapytania
-        Dim pom_Grupy_Optima_pom As String = pom_Grupy_Optima
-
         ' Every optional fragment ends with "and", so "Twr_NieAktywny = 0" always closes the
         ' chain.
         Dim pom_Twr As String = pom_Szukaj & IIf(pom_Szukaj.Trim <> "", " AND ", "") & pom_zapytanie_add & pom_DOST & " Twr_NieAktywny = 0 " & IIf(pom_Grupy.Trim <> "", " and ( (CDN.TwrGrupy.TwG_GIDTyp = 16) AND (CDN.TwrGrupy.TwG_GrOTyp = - 16) AND (CDN.TwrGrupy.TwG_GrONumer IN (" & pom_Grupy & ")) ) ", "") & IIf(pom_Producenci.Trim <> "", " AND (Twr_PrdID IN (" & pom_Producenci & ")) ", "") & IIf(pom_Dostawcy.Trim <> "", " AND (Twr_KntId IN (" & pom_Dostawcy & ")) ", "")
@@ -284,7 +282,7 @@ Public Module Pom_Cennik
             ' ones, and pom must still end with a comma here.
             pom_Twr = pom_Twr & " GROUP BY  " & pom & "  CDN.Towary.Twr_TwGGIDNumer, twr_opis, CDN.Towary.Twr_TwrId"
             Dim pom_Towary2 As DataTable
-            pom_Towary2 = Tabela_Select_local(pom_top, pom_Grupy_Optima_pom, pom_Twr, pom_Sortowanie, "FIRMA")
+            pom_Towary2 = Tabela_Select_local(pom_top, pom_Grupy_Optima, pom_Twr, pom_Sortowanie, "FIRMA")
 
             ' The columns Nazwa, kod and pom_twr_opis must exist in the result, or this throws, is
             ' logged and Nothing is returned. AcceptChanges leaves the edited rows unmodified.
@@ -323,7 +321,6 @@ Public Module Pom_Cennik
                                 Dim _Zdjecia As DataTable = Tabela_Select_local("DAB_Wartosc", "CDN.DaneBinarne", "DAB_DabID=" & row("DAB_DabID"), "", "FIRMA")
                                 If _Zdjecia.Rows.Count > 0 Then
                                     Dim _foto_byte As Byte() = _Zdjecia.Rows(0)("DAB_Wartosc")
-                                    Dim path As String = My.Request.PhysicalApplicationPath + "Zdjecia\" + pom_foto + ".jpg"
                                     ' FileMode.Create overwrites any file that appeared in the
                                     ' meantime.
                                     Dim stream As New FileStream(My.Request.PhysicalApplicationPath + "Zdjecia\" + pom_foto + ".jpg", FileMode.Create)
@@ -357,7 +354,6 @@ Public Module Pom_Cennik
                 End If
             End If
         Catch ex As Exception
-            Dim pom_f As Integer = 0
         End Try
     End Sub
 
@@ -383,7 +379,6 @@ Public Module Pom_Cennik
                                 Dim _Zdjecia As DataTable = Tabela_Select_local("DAB_Wartosc", "CDN.DaneBinarne", "DAB_DabID=" & row("DAB_DabID"), "", "FIRMA")
                                 If _Zdjecia.Rows.Count > 0 Then
                                     Dim _foto_byte As Byte() = _Zdjecia.Rows(0)("DAB_Wartosc")
-                                    Dim path As String = My.Request.PhysicalApplicationPath + "Zdjecia\" + pom_foto + ".jpg"
                                     Dim stream As New FileStream(My.Request.PhysicalApplicationPath + "Zdjecia\" + pom_foto + ".jpg", FileMode.Create)
                                     stream.Write(_foto_byte, 0, _foto_byte.Length)
                                     stream.Flush()
@@ -417,7 +412,6 @@ Public Module Pom_Cennik
                 End If
             End If
         Catch ex As Exception
-            Dim pom_f As Integer = 0
         End Try
     End Sub
 
@@ -482,7 +476,6 @@ Public Module Pom_Cennik
                 End If
             End If
         Catch ex As Exception
-            Dim pom_f As Integer = 0
         End Try
     End Sub
 

@@ -26,7 +26,6 @@ Public Class Rozliczenia
 
             If Session(Session.SessionID.ToString + "Button_Handlowiec") And Not (Session(Session.SessionID.ToString + "Button_KNF")) Then
                 Label1.Text = "   (pracujesz w trybie " & IIf(Session(Session.SessionID.ToString + "Użytkownik_Super_Handlowiec"), " SUPER ", "") & "HANDLOWCA)"
-                Dim Dane1 As New DataTable
                 If IsNothing(Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj")) Then Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj") = ""
                 Dim Dane2 As New DataTable
 
@@ -108,7 +107,6 @@ Public Class Rozliczenia
             Dim kwerenda_order As String = ""
             If Not IsNothing(Session(Session.SessionID.ToString + "Rozliczenia_SORT")) Then kwerenda_order = Session(Session.SessionID.ToString + "Rozliczenia_SORT")
 
-            Dim kwerenda4 As String = ""
             GridView1.Columns.Clear()
 
 
@@ -145,15 +143,12 @@ Public Class Rozliczenia
     End Sub
 
     Private Sub GridView1_RowDataBound(sender As Object, e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowDataBound
-        Dim item = TryCast(e.Row.DataItem, DataRowView)
         If e.Row.RowType = DataControlRowType.DataRow Then
             Try
                 With e.Row
                     Dim TD_numer = CType(.Cells(0), DataControlFieldCell)
                     Dim TD_do_rozliczenia_kwota = CType(.Cells(6), DataControlFieldCell)
-                    Dim TD_do_rozliczenia_waluta = CType(.Cells(5), DataControlFieldCell)
                     Dim TD_do_rozliczenia_kwota_w_walucie = CType(.Cells(10), DataControlFieldCell)
-                    Dim TD_do_rozliczenia_waluta_w_walucie = CType(.Cells(9), DataControlFieldCell)
 
                     If CDbl(TD_do_rozliczenia_kwota.Text) <> 0 Then
                         TD_numer.ForeColor = Drawing.Color.Red
@@ -166,7 +161,6 @@ Public Class Rozliczenia
                     End If
                 End With
             Catch ex As Exception
-                Dim aaa = 0
             End Try
         End If
     End Sub

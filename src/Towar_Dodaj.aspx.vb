@@ -154,7 +154,7 @@ Public Class Towar_Dodaj
             _blad = Zapis_Sesji()
 
         Catch ex As Exception
-            _blad = "BŁĄD => " + "Dodaj_Towar" & " (" & ex.Message & ")"
+            _blad = "BŁĄD => Dodaj_Towar (" & ex.Message & ")"
             _writeFileLOG(_blad, _GarlaTo_WS_Optima)
         End Try
         ' Logout runs on both success and failure; a failure stays on the page and says so.

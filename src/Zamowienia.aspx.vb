@@ -127,7 +127,6 @@ Public Class Zamowienia
             If Not IsNothing(Session(Session.SessionID.ToString & "Zamowienia_SORT")) Then
                 Order_ = Session(Session.SessionID.ToString & "Zamowienia_SORT")
             End If
-            Dim Having_ As String = ""
 
             GridView_Zamowienia.Columns.Clear()
 

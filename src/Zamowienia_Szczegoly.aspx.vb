@@ -120,7 +120,6 @@ Partial Public Class Zamowienia_Szczegoly
             Next dcf
 
         Catch ex As Exception
-            Dim ii As Object = 0
         End Try
 
         ' This makes the order list reload its data when it is shown again.
@@ -391,7 +390,6 @@ Partial Public Class Zamowienia_Szczegoly
                     "Firma") <= 0 Then Throw New Exception("nie zapisano")
 
             Catch ex As Exception
-                Dim ii As Object = ""
                 Label24.Text = "BŁĄD => Zamowienia_Szczegoly (" & ex.Message & ")"
                 Exit Sub
             End Try
