@@ -46,7 +46,7 @@ Module GenerujDokumenty
         ' LOG_Path is prepended as is, so it must end with a path separator. There is one file per
         ' day, named yyyy_MM_dd.log.
         SyncLock writeFileLOG_Blokada
-            writeFileLOG = New System.IO.StreamWriter(My.Settings.LOG_Path & Format(Now(), "yyyy_MM_dd") & ".log".ToString, True)
+            writeFileLOG = New System.IO.StreamWriter(My.Settings.LOG_Path & Format(Now(), "yyyy_MM_dd") & ".log", True)
             Try
                 writeFileLOG.WriteLine("")
                 writeFileLOG.WriteLine(ip & " ; " & Format(Now(), "yyyy-MM-dd HH:mm:ss:fff") & " ; " & _par)

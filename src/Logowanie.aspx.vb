@@ -81,7 +81,7 @@ Partial Public Class Logowanie
                     vIP = Context.Request.ServerVariables("REMOTE_ADDR")
                 Else
                     For Each visps In visp.Split(","c)
-                        vIP = vIP & (CType(visps, String)).Replace("'", "''") & " # "
+                        vIP = vIP & visps.Replace("'", "''") & " # "
                     Next visps
                 End If
             Catch ex As Exception

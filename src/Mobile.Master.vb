@@ -95,7 +95,7 @@ Public Class Mobile_Master
                     ' Runs backwards because RemoveAt shifts later entries down. Drops every key
                     ' beginning with the session ID and OPE_Szczegoly_ before leaving the page.
                     For i As Integer = Session.Count - 1 To 0 Step -1
-                        If Mid(Session.Keys(i).ToString, 1, Len(Session.SessionID.ToString + "OPE_Szczegoly_")) = Session.SessionID.ToString + "OPE_Szczegoly_" Then Session.RemoveAt(i)
+                        If Mid(Session.Keys(i), 1, Len(Session.SessionID.ToString + "OPE_Szczegoly_")) = Session.SessionID.ToString + "OPE_Szczegoly_" Then Session.RemoveAt(i)
                     Next
 
                     If Session("Platforma_Mobile") = 1 Then
@@ -108,7 +108,7 @@ Public Class Mobile_Master
                     Session(Session.SessionID.ToString + "Knf_Load") = True
                     ' Same backward removal as the price-list branch.
                     For i As Integer = Session.Count - 1 To 0 Step -1
-                        If Mid(Session.Keys(i).ToString, 1, Len(Session.SessionID.ToString + "OPE_Szczegoly_")) = Session.SessionID.ToString + "OPE_Szczegoly_" Then Session.RemoveAt(i)
+                        If Mid(Session.Keys(i), 1, Len(Session.SessionID.ToString + "OPE_Szczegoly_")) = Session.SessionID.ToString + "OPE_Szczegoly_" Then Session.RemoveAt(i)
                     Next
 
                     Response.Redirect("~/Knf.aspx")

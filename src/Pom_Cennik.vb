@@ -317,7 +317,7 @@ Public Module Pom_Cennik
                         For Each row As DataRow In pom_DAB.Rows
                             i = i + 1
                             Dim pom_foto As String = row("DAB_NazwaPliku")
-                            If Not System.IO.File.Exists((My.Request.PhysicalApplicationPath + "Zdjecia\" + pom_foto + ".jpg").ToString) Then
+                            If Not System.IO.File.Exists(My.Request.PhysicalApplicationPath + "Zdjecia\" + pom_foto + ".jpg") Then
                                 Dim _Zdjecia As DataTable = Tabela_Select_local("DAB_Wartosc", "CDN.DaneBinarne", "DAB_DabID=" & row("DAB_DabID"), "", "FIRMA")
                                 If _Zdjecia.Rows.Count > 0 Then
                                     Dim _foto_byte As Byte() = _Zdjecia.Rows(0)("DAB_Wartosc")
@@ -375,7 +375,7 @@ Public Module Pom_Cennik
 
                         For Each row As DataRow In pom_DAB.Rows
                             Dim pom_foto As String = row("DAB_NazwaPliku")
-                            If Not System.IO.File.Exists((My.Request.PhysicalApplicationPath + "Zdjecia\" + pom_foto + ".jpg").ToString) Then
+                            If Not System.IO.File.Exists(My.Request.PhysicalApplicationPath + "Zdjecia\" + pom_foto + ".jpg") Then
                                 Dim _Zdjecia As DataTable = Tabela_Select_local("DAB_Wartosc", "CDN.DaneBinarne", "DAB_DabID=" & row("DAB_DabID"), "", "FIRMA")
                                 If _Zdjecia.Rows.Count > 0 Then
                                     Dim _foto_byte As Byte() = _Zdjecia.Rows(0)("DAB_Wartosc")

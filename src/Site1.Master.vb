@@ -92,7 +92,7 @@ Public Class Site1
                     ' forward loop would skip keys. It removes every entry whose key starts with
                     ' the session ID and OPE_Szczegoly_.
                     For i As Integer = Session.Count - 1 To 0 Step -1
-                        If Mid(Session.Keys(i).ToString, 1, Len(Session.SessionID.ToString + "OPE_Szczegoly_")) = Session.SessionID.ToString + "OPE_Szczegoly_" Then
+                        If Mid(Session.Keys(i), 1, Len(Session.SessionID.ToString + "OPE_Szczegoly_")) = Session.SessionID.ToString + "OPE_Szczegoly_" Then
                             Session.RemoveAt(i)
                         End If
                     Next
@@ -107,7 +107,7 @@ Public Class Site1
 
                     Session(Session.SessionID.ToString + "Knf_Load") = True
                     For i As Integer = Session.Count - 1 To 0 Step -1
-                        If Mid(Session.Keys(i).ToString, 1, Len(Session.SessionID.ToString + "OPE_Szczegoly_")) = Session.SessionID.ToString + "OPE_Szczegoly_" Then
+                        If Mid(Session.Keys(i), 1, Len(Session.SessionID.ToString + "OPE_Szczegoly_")) = Session.SessionID.ToString + "OPE_Szczegoly_" Then
                             Session.RemoveAt(i)
                         End If
                     Next

@@ -61,7 +61,7 @@ Partial Public Class Zamowienia_Szczegoly
                     ' The document is created for the current client when Button_Handlowiec is
                     ' set, otherwise for the logged-in operator.
                     Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Numer_Zamowienia") = GenerujDokumenty.Dodaj_Dokument(CBool(Session(Session.SessionID.ToString + "JK_WWW_Rezerwacje_Demo")), CStr(IIf(CBool(Session(Session.SessionID.ToString + "Button_Handlowiec")), Session(Session.SessionID.ToString + "Aktualny_Klient_ID"), Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID"))), CStr(Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Numer_Zamowienia")), CType(Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_TBL_Zaznaczen"), ArrayList))
-                    Label1.Text = CStr(" Nowe zamówienie - " & Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Numer_Zamowienia"))
+                    Label1.Text = " Nowe zamówienie - " & Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Numer_Zamowienia")
 
                 Else
 
@@ -212,9 +212,9 @@ Partial Public Class Zamowienia_Szczegoly
             TextBox_Termin_Rezerwacji.Text = Format(GridView_Zamowienia_Naglowek.Rows(0).Item("TrN_DataWys"), "yyyy-MM-dd")
 
             ' The header total is appended to the column name, for example "Netto razem: 150.00".
-            Netto_razem = CStr("razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("Netto"))
-            VAT_razem = CStr("razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("VAT"))
-            Brutto_razem = CStr("razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("Brutto"))
+            Netto_razem = "razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("Netto")
+            VAT_razem = "razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("VAT")
+            Brutto_razem = "razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("Brutto")
 
         End If
 
@@ -319,7 +319,7 @@ Partial Public Class Zamowienia_Szczegoly
             For intCounter = 0 To Session.Count - 1
                 ' Matches keys that start with the session ID followed by _Grid_Row_. Their values
                 ' are set to 0, not removed.
-                If (Mid(CType(Session.Contents.Keys(intCounter), String), 1, (Session.SessionID.ToString + "_Grid_Row_").Length) = Session.SessionID.ToString + "_Grid_Row_") Then
+                If (Mid(Session.Contents.Keys(intCounter), 1, (Session.SessionID.ToString + "_Grid_Row_").Length) = Session.SessionID.ToString + "_Grid_Row_") Then
                     Session.Item(Session.Contents.Keys(intCounter)) = 0
                 End If
             Next
@@ -353,7 +353,7 @@ Partial Public Class Zamowienia_Szczegoly
 
             Dim intCounter As Integer
             For intCounter = 0 To Session.Count - 1
-                If (Mid(CType(Session.Contents.Keys(intCounter), String), 1, (Session.SessionID.ToString + "_Grid_Row_").Length) = Session.SessionID.ToString + "_Grid_Row_") Then
+                If (Mid(Session.Contents.Keys(intCounter), 1, (Session.SessionID.ToString + "_Grid_Row_").Length) = Session.SessionID.ToString + "_Grid_Row_") Then
                     Session.Item(Session.Contents.Keys(intCounter)) = 0
                 End If
             Next
@@ -396,7 +396,7 @@ Partial Public Class Zamowienia_Szczegoly
 
             Dim intCounter As Integer
             For intCounter = 0 To Session.Count - 1
-                If (Mid(CType(Session.Contents.Keys(intCounter), String), 1, (Session.SessionID.ToString + "_Grid_Row_").Length) = Session.SessionID.ToString + "_Grid_Row_") Then
+                If (Mid(Session.Contents.Keys(intCounter), 1, (Session.SessionID.ToString + "_Grid_Row_").Length) = Session.SessionID.ToString + "_Grid_Row_") Then
                     Session.Item(Session.Contents.Keys(intCounter)) = 0
                 End If
             Next
