@@ -155,8 +155,6 @@ Partial Public Class Zamowienia_Szczegoly
 
     Private Sub wczytaj_zamowienie(ByVal numer_zamowienia As String)
 
-        ' 1. Define the SELECT list (the fields and their aliases)
-
         Dim Pola_wybrane As String =
         "  TrE_IloscJM as [Zamawiam], TrE_CenaT as [Cena], TrE_TwrKod as [Kod], " +
         "(case when (exists(select top(1) TrA_Wartosc from cdn.TraElemAtr where TrA_TrEId = TrE_TrEID and TrA_Kod = '" + My.Settings.Atrybut_Zamiennika + "' and TrA_Wartosc = 'Tak') ) then 'Tak' else 'Nie' end) as [Zamiennik] , " +
@@ -169,7 +167,6 @@ Partial Public Class Zamowienia_Szczegoly
             "TrN_DataWys, Trn_Opis,  " +
             "Trn_razemNetto as [Netto], Trn_razemBrutto - Trn_razemNetto as [VAT], Trn_razemBrutto as [Brutto] "
 
-        ' 2. Define the tables and joins
         Dim SKAD As String = "" +
         "CDN.TraElem " +
         "INNER JOIN CDN.TraNag " +
@@ -177,7 +174,6 @@ Partial Public Class Zamowienia_Szczegoly
         Dim SKAD_2 As String = "" +
         "CDN.TraNag "
 
-        ' 3. Define a Sort column
         Dim SORT As String = ""
         If Not IsNothing(Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_SORT")) Then
             ' The sort key is bracket-quoted with ] doubled so it stays one identifier. For
