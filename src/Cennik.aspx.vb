@@ -241,17 +241,17 @@ Public Class Cennik
 
             For Each dc As DataColumn In pom__dt_Towary1.Columns
                 If dc.DataType.Name = "Boolean" Then
-                    Dim chkCtrl As New CheckBoxField()
-                    chkCtrl.HeaderText = dc.ColumnName
-                    chkCtrl.DataField = dc.ColumnName
-                    chkCtrl.SortExpression = dc.ColumnName
-                    GridView1.Columns.Add(chkCtrl)
+                    Dim Kolumna As New CheckBoxField()
+                    Kolumna.HeaderText = dc.ColumnName
+                    Kolumna.DataField = dc.ColumnName
+                    Kolumna.SortExpression = dc.ColumnName
+                    GridView1.Columns.Add(Kolumna)
                 Else
-                    Dim chkCtrl As New BoundField()
-                    chkCtrl.HeaderText = dc.ColumnName
-                    chkCtrl.DataField = dc.ColumnName
-                    chkCtrl.SortExpression = dc.ColumnName
-                    GridView1.Columns.Add(chkCtrl)
+                    Dim Kolumna As New BoundField()
+                    Kolumna.HeaderText = dc.ColumnName
+                    Kolumna.DataField = dc.ColumnName
+                    Kolumna.SortExpression = dc.ColumnName
+                    GridView1.Columns.Add(Kolumna)
                 End If
             Next
             GridView1.AutoGenerateColumns = False
@@ -278,17 +278,17 @@ Public Class Cennik
 
             For Each dc As DataColumn In pom__dt_Towary2.Columns
                 If dc.DataType.Name = "Boolean" Then
-                    Dim chkCtrl As New CheckBoxField()
-                    chkCtrl.HeaderText = dc.ColumnName
-                    chkCtrl.DataField = dc.ColumnName
-                    chkCtrl.SortExpression = dc.ColumnName
-                    GridView2.Columns.Add(chkCtrl)
+                    Dim Kolumna As New CheckBoxField()
+                    Kolumna.HeaderText = dc.ColumnName
+                    Kolumna.DataField = dc.ColumnName
+                    Kolumna.SortExpression = dc.ColumnName
+                    GridView2.Columns.Add(Kolumna)
                 Else
-                    Dim chkCtrl As New BoundField()
-                    chkCtrl.HeaderText = dc.ColumnName
-                    chkCtrl.DataField = dc.ColumnName
-                    chkCtrl.SortExpression = dc.ColumnName
-                    GridView2.Columns.Add(chkCtrl)
+                    Dim Kolumna As New BoundField()
+                    Kolumna.HeaderText = dc.ColumnName
+                    Kolumna.DataField = dc.ColumnName
+                    Kolumna.SortExpression = dc.ColumnName
+                    GridView2.Columns.Add(Kolumna)
                 End If
             Next
             GridView2.AutoGenerateColumns = False
@@ -424,13 +424,13 @@ Public Class Cennik
 
             If Session(Session.SessionID.ToString + "Cennik_Pokaz_Dostawcow") Then
 
-                For Each pom In Tbl_Cennik_Dostawcy_Zaznaczone2
+                For Each pom In Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy
                     CheckBoxList_Dostawcy.Items(pom).Selected = True
                 Next
             End If
 
             If Session(Session.SessionID.ToString + "Cennik_Pokaz_Producentow") Then
-                For Each pom In Tbl_Cennik_Producenci_Zaznaczone2
+                For Each pom In Tbl_Cennik_Producenci_Zaznaczone_Indeksy
                     CheckBoxList_Producenci.Items(pom).Selected = True
                 Next
             End If
@@ -482,8 +482,8 @@ Public Class Cennik
             For Each Komorka As DataControlFieldCell In sender.Rows(Index).Cells
                 If Komorka.ContainingField.HeaderText = "ID" Then Towar_ID = Komorka.Text
             Next
-            Dim txtComment As TextBox = Nothing
-            Dim txtComment_Label_Ilosc As TextBox = Nothing
+            Dim pom_TextBox As TextBox = Nothing
+            Dim pom_TextBox_Ilosc As TextBox = Nothing
             Dim Label_Cena As Label = Nothing
             Dim Cena As Double = 0
 
@@ -498,10 +498,10 @@ Public Class Cennik
                     End If
 
                     If TypeOf ctrl Is TextBox Then
-                        txtComment = CType(ctrl, TextBox)
-                        If txtComment.ID = "txtRow" Then
-                            Session(Session.SessionID.ToString + "LastFocus") = txtComment.ClientID
-                            txtComment_Label_Ilosc = txtComment
+                        pom_TextBox = CType(ctrl, TextBox)
+                        If pom_TextBox.ID = "txtRow" Then
+                            Session(Session.SessionID.ToString + "LastFocus") = pom_TextBox.ClientID
+                            pom_TextBox_Ilosc = pom_TextBox
 
                         End If
 
@@ -519,15 +519,15 @@ Public Class Cennik
                     Session("Kafelki_Ilosc") += 1
                     Session("Kafelki_Wartosc") = CDbl(Session("Kafelki_Wartosc").ToString.Replace(".", ",")) + Cena
 
-                    txtComment_Label_Ilosc.Text = CDbl(txtComment_Label_Ilosc.Text) + 1
+                    pom_TextBox_Ilosc.Text = CDbl(pom_TextBox_Ilosc.Text) + 1
 
                 Case "MINUS"
-                    If CDbl(txtComment_Label_Ilosc.Text) > 0 Then
+                    If CDbl(pom_TextBox_Ilosc.Text) > 0 Then
                         Session(Session.SessionID.ToString + "_Grid_Row_" + Towar_ID) -= 1
                         Session("Kafelki_Ilosc") -= 1
                         Session("Kafelki_Wartosc") = CDbl(Session("Kafelki_Wartosc").ToString.Replace(".", ",")) - Cena
 
-                        txtComment_Label_Ilosc.Text = CDbl(txtComment_Label_Ilosc.Text) - 1
+                        pom_TextBox_Ilosc.Text = CDbl(pom_TextBox_Ilosc.Text) - 1
                     End If
             End Select
 
@@ -552,17 +552,17 @@ Public Class Cennik
 
             '2017-10-08 dodane przesłonięcie labela opis dużymi literami, bo się EAN i Nazwa rozjeżdżały
             Try
-                Dim txtComment As TextBox = Nothing
+                Dim pom_TextBox As TextBox = Nothing
                 Dim Label_Cena As Label = Nothing
                 For Each ctrl As Object In e.Row.Cells(0).Controls
                     If TypeOf ctrl Is TextBox Then
-                        txtComment = CType(ctrl, TextBox)
-                        Select Case txtComment.ID
+                        pom_TextBox = CType(ctrl, TextBox)
+                        Select Case pom_TextBox.ID
                             Case "txtRow"
                                 If Not IsNothing(Session(Session.SessionID.ToString + "_Grid_Row_" + CStr(e.Row.DataItem("ID")))) Then
-                                    txtComment.Text = Session(Session.SessionID.ToString + "_Grid_Row_" + CStr(e.Row.DataItem("ID")))
+                                    pom_TextBox.Text = Session(Session.SessionID.ToString + "_Grid_Row_" + CStr(e.Row.DataItem("ID")))
                                 Else
-                                    txtComment.Text = 0
+                                    pom_TextBox.Text = 0
                                 End If
 
                             Case "TextBox1"
@@ -572,7 +572,7 @@ Public Class Cennik
                                 Dim Komórka_Opis As DataControlFieldCell = e.Row.Cells(Session(Session.SessionID.ToString + CType(sender, GridView).ID + "_EAN_KolIndex"))
                                 Dim Komórka_Nazwa As DataControlFieldCell = e.Row.Cells(Session(Session.SessionID.ToString + CType(sender, GridView).ID + "_Nazwa_KolIndex"))
 
-                                txtComment.Text = Komórka_Opis.Text.Replace("&nbsp;", "") + vbCrLf + Komórka_Nazwa.Text.Replace("&nbsp;", "")
+                                pom_TextBox.Text = Komórka_Opis.Text.Replace("&nbsp;", "") + vbCrLf + Komórka_Nazwa.Text.Replace("&nbsp;", "")
 
                         End Select
 
@@ -643,12 +643,12 @@ Public Class Cennik
             Next
         Next
     End Sub
-    Private Sub Pom_Cennik_Grupy_Zaznaczone2(ByVal pom_node As TreeNode)
+    Private Sub Pom_Cennik_Grupy_Zaznacz_Wszystkie(ByVal pom_node As TreeNode)
         Tbl_Cennik_Grupy_Zaznaczone.Add(pom_node.Value)
         For Each node As TreeNode In pom_node.ChildNodes
             Tbl_Cennik_Grupy_Zaznaczone.Add(node.Value)
             For Each node_pom As TreeNode In node.ChildNodes
-                Pom_Cennik_Grupy_Zaznaczone2(node_pom)
+                Pom_Cennik_Grupy_Zaznacz_Wszystkie(node_pom)
             Next
         Next
     End Sub
@@ -657,14 +657,14 @@ Public Class Cennik
         For i = 0 To pom_CheckBoxList.Items.Count - 1
             If pom_CheckBoxList.Items(i).Selected Then
                 Tbl_Cennik_Producenci_Zaznaczone.Add(pom_CheckBoxList.Items(i).Value)
-                Tbl_Cennik_Producenci_Zaznaczone2.Add(i)
+                Tbl_Cennik_Producenci_Zaznaczone_Indeksy.Add(i)
             End If
         Next
     End Sub
-    Private Sub Pom_Cennik_Producenci_Zaznaczone2(ByVal pom_CheckBoxList As CheckBoxList)
+    Private Sub Pom_Cennik_Producenci_Zaznacz_Wszystkie(ByVal pom_CheckBoxList As CheckBoxList)
         For i = 0 To pom_CheckBoxList.Items.Count - 1
             Tbl_Cennik_Producenci_Zaznaczone.Add(pom_CheckBoxList.Items(i).Value)
-            Tbl_Cennik_Producenci_Zaznaczone2.Add(i)
+            Tbl_Cennik_Producenci_Zaznaczone_Indeksy.Add(i)
         Next
     End Sub
 
@@ -672,14 +672,14 @@ Public Class Cennik
         For i = 0 To pom_CheckBoxList.Items.Count - 1
             If pom_CheckBoxList.Items(i).Selected Then
                 Tbl_Cennik_Dostawcy_Zaznaczone.Add("'" + pom_CheckBoxList.Items(i).Value + "'")
-                Tbl_Cennik_Dostawcy_Zaznaczone2.Add(i)
+                Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy.Add(i)
             End If
         Next
     End Sub
-    Private Sub Pom_Cennik_Dostawcy_Zaznaczone2(ByVal pom_CheckBoxList As CheckBoxList)
+    Private Sub Pom_Cennik_Dostawcy_Zaznacz_Wszystkie(ByVal pom_CheckBoxList As CheckBoxList)
         For i = 0 To pom_CheckBoxList.Items.Count - 1
             Tbl_Cennik_Dostawcy_Zaznaczone.Add("'" + pom_CheckBoxList.Items(i).Value + "'")
-            Tbl_Cennik_Dostawcy_Zaznaczone2.Add(i)
+            Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy.Add(i)
         Next
     End Sub
 
@@ -717,11 +717,11 @@ Public Class Cennik
 
         If Session(Session.SessionID.ToString + "RadioButtonList_Kafelki_Lista") = True Then
 
-            Dim aaa As Integer = -1
+            Dim pom_Index_kolumny_ID As Integer = -1
 
             For Each col As DataControlField In GridViewProduktyKafelki1.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridViewProduktyKafelki1.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridViewProduktyKafelki1.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -734,7 +734,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
 
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), 0})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), 0})
                     End If
                 Catch ex As Exception
 
@@ -744,11 +744,11 @@ Public Class Cennik
 
             '________________________________________________________________________________
 
-            aaa = -1
+            pom_Index_kolumny_ID = -1
 
             For Each col As DataControlField In GridViewProduktyKafelki2.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridViewProduktyKafelki2.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridViewProduktyKafelki2.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -761,7 +761,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
 
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), 0})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), 0})
                     End If
                 Catch ex As Exception
 
@@ -771,11 +771,11 @@ Public Class Cennik
 
             '________________________________________________________________________________
 
-            aaa = -1
+            pom_Index_kolumny_ID = -1
 
             For Each col As DataControlField In GridViewProduktyKafelki3.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridViewProduktyKafelki3.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridViewProduktyKafelki3.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -789,7 +789,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
 
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), 0})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), 0})
                     End If
                 Catch ex As Exception
 
@@ -799,11 +799,11 @@ Public Class Cennik
         Else
 
 
-            Dim aaa As Integer = -1
+            Dim pom_Index_kolumny_ID As Integer = -1
 
             For Each col As DataControlField In GridView1.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridView1.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridView1.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -816,7 +816,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
                         Dim CheckBox_Zamiennik As CheckBox = row.FindControl("CheckBox_Zamiennik")
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), IIf(CheckBox_Zamiennik.Checked, 1, 0)})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), IIf(CheckBox_Zamiennik.Checked, 1, 0)})
                     End If
                 Catch ex As Exception
 
@@ -828,11 +828,11 @@ Public Class Cennik
 
             'GridView2
 
-            aaa = -1
+            pom_Index_kolumny_ID = -1
 
             For Each col As DataControlField In GridView2.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridView2.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridView2.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -845,7 +845,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
                         Dim CheckBox_Zamiennik As CheckBox = row.FindControl("CheckBox_Zamiennik0")
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), IIf(CheckBox_Zamiennik.Checked, 1, 0)})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), IIf(CheckBox_Zamiennik.Checked, 1, 0)})
                     End If
                 Catch ex As Exception
 
@@ -872,11 +872,11 @@ Public Class Cennik
 
         If Session(Session.SessionID.ToString + "RadioButtonList_Kafelki_Lista") = True Then
 
-            Dim aaa As Integer = -1
+            Dim pom_Index_kolumny_ID As Integer = -1
 
             For Each col As DataControlField In GridViewProduktyKafelki1.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridViewProduktyKafelki1.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridViewProduktyKafelki1.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -889,7 +889,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
 
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), 0})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), 0})
                     End If
                 Catch ex As Exception
 
@@ -899,11 +899,11 @@ Public Class Cennik
 
             '________________________________________________________________________________
 
-            aaa = -1
+            pom_Index_kolumny_ID = -1
 
             For Each col As DataControlField In GridViewProduktyKafelki2.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridViewProduktyKafelki2.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridViewProduktyKafelki2.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -916,7 +916,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
 
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), 0})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), 0})
                     End If
                 Catch ex As Exception
 
@@ -926,11 +926,11 @@ Public Class Cennik
 
             '________________________________________________________________________________
 
-            aaa = -1
+            pom_Index_kolumny_ID = -1
 
             For Each col As DataControlField In GridViewProduktyKafelki3.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridViewProduktyKafelki3.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridViewProduktyKafelki3.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -944,7 +944,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
 
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), 0})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), 0})
                     End If
                 Catch ex As Exception
 
@@ -954,11 +954,11 @@ Public Class Cennik
         Else
 
 
-            Dim aaa As Integer = -1
+            Dim pom_Index_kolumny_ID As Integer = -1
 
             For Each col As DataControlField In GridView1.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridView1.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridView1.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -971,7 +971,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
                         Dim CheckBox_Zamiennik As CheckBox = row.FindControl("CheckBox_Zamiennik")
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), IIf(CheckBox_Zamiennik.Checked, 1, 0)})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), IIf(CheckBox_Zamiennik.Checked, 1, 0)})
                     End If
                 Catch ex As Exception
 
@@ -983,11 +983,11 @@ Public Class Cennik
 
             'GridView2
 
-            aaa = -1
+            pom_Index_kolumny_ID = -1
 
             For Each col As DataControlField In GridView2.Columns
                 If col.HeaderText = "ID" Then
-                    aaa = GridView2.Columns.IndexOf(col)
+                    pom_Index_kolumny_ID = GridView2.Columns.IndexOf(col)
                     Exit For
                 End If
             Next
@@ -1000,7 +1000,7 @@ Public Class Cennik
                     If Wartosc > 0 Then
                         'ten może być mniejszy od 1.
                         Dim CheckBox_Zamiennik As CheckBox = row.FindControl("CheckBox_Zamiennik0")
-                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(aaa).Text), IIf(CheckBox_Zamiennik.Checked, 1, 0)})
+                        Tbl_Zaznaczone.Add({Wartosc, CInt(row.Cells(pom_Index_kolumny_ID).Text), IIf(CheckBox_Zamiennik.Checked, 1, 0)})
                     End If
                 Catch ex As Exception
 
@@ -1050,7 +1050,7 @@ Public Class Cennik
         Session(Session.SessionID.ToString + "Cennik_Load") = True
 
         Tbl_Cennik_Dostawcy_Zaznaczone = New ArrayList
-        Tbl_Cennik_Dostawcy_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy = New ArrayList
 
         Session(Session.SessionID.ToString + "Cennik_Towary_Szukaj") = TextBox_Szukaj.Text.Trim
 
@@ -1062,7 +1062,7 @@ Public Class Cennik
         Session(Session.SessionID.ToString + "Cennik_Load") = True
 
         Tbl_Cennik_Producenci_Zaznaczone = New ArrayList
-        Tbl_Cennik_Producenci_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Producenci_Zaznaczone_Indeksy = New ArrayList
 
         Session(Session.SessionID.ToString + "Cennik_Towary_Szukaj") = TextBox_Szukaj.Text.Trim
 
@@ -1144,10 +1144,10 @@ Public Class Cennik
     Protected Sub ImageButtonProducenci_Zaznacz_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButtonProducenci_Zaznacz.Click
 
         Tbl_Cennik_Producenci_Zaznaczone = New ArrayList
-        Tbl_Cennik_Producenci_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Producenci_Zaznaczone_Indeksy = New ArrayList
 
         If CheckBoxList_Producenci.Items.Count > 0 Then
-            Pom_Cennik_Producenci_Zaznaczone2(CheckBoxList_Producenci)
+            Pom_Cennik_Producenci_Zaznacz_Wszystkie(CheckBoxList_Producenci)
         End If
 
         Session(Session.SessionID.ToString + "Cennik_Towary_Szukaj") = TextBox_Szukaj.Text.Trim
@@ -1158,7 +1158,7 @@ Public Class Cennik
 
     Protected Sub ImageButton_Producenci_Odznacz_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Producenci_Odznacz.Click
         Tbl_Cennik_Producenci_Zaznaczone = New ArrayList
-        Tbl_Cennik_Producenci_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Producenci_Zaznaczone_Indeksy = New ArrayList
 
         Session(Session.SessionID.ToString + "Cennik_Towary_Szukaj") = TextBox_Szukaj.Text.Trim
 
@@ -1168,7 +1168,7 @@ Public Class Cennik
 
     Protected Sub ImageButton_Producenci_Odswiez_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Producenci_Odswiez.Click
         Tbl_Cennik_Producenci_Zaznaczone = New ArrayList
-        Tbl_Cennik_Producenci_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Producenci_Zaznaczone_Indeksy = New ArrayList
 
         Pom_Cennik_Producenci_Zaznaczone(CheckBoxList_Producenci)
 
@@ -1178,10 +1178,10 @@ Public Class Cennik
 
     Protected Sub ImageButton_Dostawcy_Zaznacz_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Dostawcy_Zaznacz.Click
         Tbl_Cennik_Dostawcy_Zaznaczone = New ArrayList
-        Tbl_Cennik_Dostawcy_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy = New ArrayList
 
         If CheckBoxList_Dostawcy.Items.Count > 0 Then
-            Pom_Cennik_Dostawcy_Zaznaczone2(CheckBoxList_Dostawcy)
+            Pom_Cennik_Dostawcy_Zaznacz_Wszystkie(CheckBoxList_Dostawcy)
         End If
 
         Session(Session.SessionID.ToString + "Cennik_Towary_Szukaj") = TextBox_Szukaj.Text.Trim
@@ -1192,7 +1192,7 @@ Public Class Cennik
 
     Protected Sub ImageButton_Dostawcy_Odznacz_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Dostawcy_Odznacz.Click
         Tbl_Cennik_Dostawcy_Zaznaczone = New ArrayList
-        Tbl_Cennik_Dostawcy_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy = New ArrayList
 
         Session(Session.SessionID.ToString + "Cennik_Towary_Szukaj") = TextBox_Szukaj.Text.Trim
 
@@ -1202,7 +1202,7 @@ Public Class Cennik
 
     Protected Sub ImageButton_Dostawcy_Odswiez_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Dostawcy_Odswiez.Click
         Tbl_Cennik_Dostawcy_Zaznaczone = New ArrayList
-        Tbl_Cennik_Dostawcy_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy = New ArrayList
 
         Pom_Cennik_Dostawcy_Zaznaczone(CheckBoxList_Dostawcy)
 
@@ -1216,7 +1216,7 @@ Public Class Cennik
 
         If TreeView_Grupy.Nodes.Count > 0 Then
             For Each Wezel As TreeNode In TreeView_Grupy.Nodes
-                Pom_Cennik_Grupy_Zaznaczone2(Wezel)
+                Pom_Cennik_Grupy_Zaznacz_Wszystkie(Wezel)
             Next
         End If
 

@@ -299,17 +299,17 @@ Public Class Cennik_Mobile
 
             'zaznaczanie dostawców
             If Session(Session.SessionID.ToString & "Cennik_Pokaz_Dostawcow") Then
-                ' Selections are restored by item position (the ...Zaznaczone2 lists hold
+                ' Selections are restored by item position (the ..._Indeksy lists hold
                 ' indexes). They are correct only while the list comes back in the same order as
                 ' when it was ticked.
-                For Each pom In Tbl_Cennik_Dostawcy_Zaznaczone2
+                For Each pom In Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy
                     Me.CheckBoxList_Dostawcy.Items(pom).Selected = True
                 Next
             End If
 
             'zaznaczanie producentów
             If Session(Session.SessionID.ToString & "Cennik_Pokaz_Producentow") Then
-                For Each pom In Tbl_Cennik_Producenci_Zaznaczone2
+                For Each pom In Tbl_Cennik_Producenci_Zaznaczone_Indeksy
                     Me.CheckBoxList_Producenci.Items(pom).Selected = True
                 Next
             End If
@@ -356,7 +356,7 @@ Public Class Cennik_Mobile
                 If pom_Komorka.ContainingField.HeaderText = "ID" Then pom_Towar_ID = pom_Komorka.Text
             Next
             Dim pom_TextBox As TextBox = Nothing
-            Dim pom_TextBox2 As TextBox = Nothing
+            Dim pom_TextBox_Ilosc As TextBox = Nothing
             Dim pom_Label_Cena As Label = Nothing
             Dim pom_Cena As Double = 0
 
@@ -375,7 +375,7 @@ Public Class Cennik_Mobile
                         pom_TextBox = CType(c, TextBox)
                         If pom_TextBox.ID = "txtRow" Then
                             Session(Session.SessionID.ToString & "LastFocus") = pom_TextBox.ClientID
-                            pom_TextBox2 = pom_TextBox
+                            pom_TextBox_Ilosc = pom_TextBox
                         End If
                     End If
                 Next
@@ -395,16 +395,16 @@ Public Class Cennik_Mobile
                     ' of "3.20" read as 3,2 gives 15,7.
                     Session("Kafelki_Wartosc") = Session("Kafelki_Wartosc").ToString().Replace(".", ",") + pom_Cena
 
-                    pom_TextBox2.Text = pom_TextBox2.Text + 1
+                    pom_TextBox_Ilosc.Text = pom_TextBox_Ilosc.Text + 1
                 Case "MINUS"
                     ' Decrements only while the box shows more than zero, so a row cannot go below
                     ' zero.
-                    If CDbl(pom_TextBox2.Text) > 0 Then
+                    If CDbl(pom_TextBox_Ilosc.Text) > 0 Then
                         Session(Session.SessionID.ToString & "_Grid_Row_" & pom_Towar_ID) -= 1
                         Session("Kafelki_Ilosc") = Session("Kafelki_Ilosc") - 1
                         Session("Kafelki_Wartosc") = Session("Kafelki_Wartosc").ToString().Replace(".", ",") - pom_Cena
 
-                        pom_TextBox2.Text = pom_TextBox2.Text - 1
+                        pom_TextBox_Ilosc.Text = pom_TextBox_Ilosc.Text - 1
                     End If
                 Case Else
 
@@ -451,13 +451,13 @@ Public Class Cennik_Mobile
                             ' This ID belongs to a TextBox, not a Label. It gets the EAN and the
                             ' name on two lines.
                             Case "Label_OpisKaf"
-                                Dim pom_DataControlFieldCell As DataControlFieldCell
-                                Dim pom_DataControlFieldCell1 As DataControlFieldCell
-                                pom_DataControlFieldCell = CType(e.Row.Cells(Session(Session.SessionID.ToString & "EAN_KolIndex")), DataControlFieldCell)
-                                pom_DataControlFieldCell1 = CType(e.Row.Cells(Session(Session.SessionID.ToString & "Nazwa_KolIndex")), DataControlFieldCell)
+                                Dim pom_Komorka_EAN As DataControlFieldCell
+                                Dim pom_Komorka_Nazwa As DataControlFieldCell
+                                pom_Komorka_EAN = CType(e.Row.Cells(Session(Session.SessionID.ToString & "EAN_KolIndex")), DataControlFieldCell)
+                                pom_Komorka_Nazwa = CType(e.Row.Cells(Session(Session.SessionID.ToString & "Nazwa_KolIndex")), DataControlFieldCell)
                                 ' Empty cells render as &nbsp;, which is stripped so that blank
                                 ' values do not show as entities.
-                                pom_TextBox.Text = pom_DataControlFieldCell.Text.Replace("&nbsp;", "") + "" + vbNewLine + "" + pom_DataControlFieldCell1.Text.Replace("&nbsp;", "")
+                                pom_TextBox.Text = pom_Komorka_EAN.Text.Replace("&nbsp;", "") + "" + vbNewLine + "" + pom_Komorka_Nazwa.Text.Replace("&nbsp;", "")
                         End Select
                     End If
 
@@ -466,9 +466,9 @@ Public Class Cennik_Mobile
                         pom_Label = CType(c, Label)
                         Select Case pom_Label.ID
                             Case "Label_Cena"
-                                Dim pom_DataControlFieldCell3 As DataControlFieldCell
-                                pom_DataControlFieldCell3 = CType(e.Row.Cells(Session(Session.SessionID.ToString & "Cena_Knt_Po_Rabacie_KolIndex")), DataControlFieldCell)
-                                pom_Label.Text = pom_DataControlFieldCell3.Text
+                                Dim pom_Komorka_Cena As DataControlFieldCell
+                                pom_Komorka_Cena = CType(e.Row.Cells(Session(Session.SessionID.ToString & "Cena_Knt_Po_Rabacie_KolIndex")), DataControlFieldCell)
+                                pom_Label.Text = pom_Komorka_Cena.Text
                             Case Else
 
                         End Select
@@ -528,12 +528,12 @@ Public Class Cennik_Mobile
     ''' <summary>
     ''' Same walk as Pom_Cennik_Grupy_Zaznaczone, but it adds every node whether checked or not.
     ''' </summary>
-    Private Sub Pom_Cennik_Grupy_Zaznaczone2(pom_node As TreeNode)
+    Private Sub Pom_Cennik_Grupy_Zaznacz_Wszystkie(pom_node As TreeNode)
         Tbl_Cennik_Grupy_Zaznaczone.Add(pom_node.Value)
         For Each elem As TreeNode In pom_node.ChildNodes
             Tbl_Cennik_Grupy_Zaznaczone.Add(elem.Value)
             For Each elem1 As TreeNode In elem.ChildNodes
-                Pom_Cennik_Grupy_Zaznaczone2(elem1)
+                Pom_Cennik_Grupy_Zaznacz_Wszystkie(elem1)
             Next
         Next
     End Sub
@@ -546,15 +546,15 @@ Public Class Cennik_Mobile
         For i As Integer = 0 To pom_CheckBoxList.Items.Count - 1
             If pom_CheckBoxList.Items(i).Selected Then
                 Tbl_Cennik_Producenci_Zaznaczone.Add(pom_CheckBoxList.Items(i).Value)
-                Tbl_Cennik_Producenci_Zaznaczone2.Add(i)
+                Tbl_Cennik_Producenci_Zaznaczone_Indeksy.Add(i)
             End If
         Next
     End Sub
 
-    Private Sub Pom_Cennik_Producenci_Zaznaczone2(pom_CheckBoxList As CheckBoxList)
+    Private Sub Pom_Cennik_Producenci_Zaznacz_Wszystkie(pom_CheckBoxList As CheckBoxList)
         For i As Integer = 0 To pom_CheckBoxList.Items.Count - 1
             Tbl_Cennik_Producenci_Zaznaczone.Add(pom_CheckBoxList.Items(i).Value)
-            Tbl_Cennik_Producenci_Zaznaczone2.Add(i)
+            Tbl_Cennik_Producenci_Zaznaczone_Indeksy.Add(i)
         Next
     End Sub
 
@@ -563,15 +563,15 @@ Public Class Cennik_Mobile
             If pom_CheckBoxList.Items(i).Selected Then
                 ' Supplier values are stored in single quotes, unlike producer values.
                 Tbl_Cennik_Dostawcy_Zaznaczone.Add("'" & pom_CheckBoxList.Items(i).Value & "'")
-                Tbl_Cennik_Dostawcy_Zaznaczone2.Add(i)
+                Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy.Add(i)
             End If
         Next
     End Sub
 
-    Private Sub Pom_Cennik_Dostawcy_Zaznaczone2(pom_CheckBoxList As CheckBoxList)
+    Private Sub Pom_Cennik_Dostawcy_Zaznacz_Wszystkie(pom_CheckBoxList As CheckBoxList)
         For i As Integer = 0 To pom_CheckBoxList.Items.Count - 1
             Tbl_Cennik_Dostawcy_Zaznaczone.Add("'" & pom_CheckBoxList.Items(i).Value & "'")
-            Tbl_Cennik_Dostawcy_Zaznaczone2.Add(i)
+            Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy.Add(i)
         Next
     End Sub
 
@@ -611,7 +611,7 @@ Public Class Cennik_Mobile
     End Sub
 
     Protected Sub Button_Dodaj_Do_Biezacego_Click(sender As Object, e As EventArgs) Handles Button_Dodaj_Do_Biezacego.Click
-        Dim _ArrayList As New System.Collections.ArrayList
+        Dim Tbl_Zaznaczone As New System.Collections.ArrayList
 
         Dim pom_Index_kolumny_ID As Integer = -1
         ' The ID column is found by its header. If it is missing, the index stays -1, each row's
@@ -626,19 +626,19 @@ Public Class Cennik_Mobile
         For Each pom_GridViewRow As GridViewRow In Me.GridViewProduktyKafelki.Rows
             Try
                 Dim pom_TextBox As TextBox = CType(pom_GridViewRow.Cells(0).FindControl("txtRow"), TextBox)
-                Dim pom_Row As Double = pom_TextBox.Text
-                If pom_Row > 0 Then
+                Dim pom_Ilosc As Double = pom_TextBox.Text
+                If pom_Ilosc > 0 Then
                     ' Each entry holds quantity, product ID and 0. Rows whose text cannot be read
                     ' as a number are skipped without notice.
-                    _ArrayList.Add(New Double() {pom_Row, CInt(pom_GridViewRow.Cells(pom_Index_kolumny_ID).Text), 0})
+                    Tbl_Zaznaczone.Add(New Double() {pom_Ilosc, CInt(pom_GridViewRow.Cells(pom_Index_kolumny_ID).Text), 0})
                 End If
             Catch ex As Exception
             End Try
         Next
 
         ' With nothing counted above zero, the click does nothing.
-        If _ArrayList.Count > 0 Then
-            Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_TBL_Zaznaczen") = _ArrayList
+        If Tbl_Zaznaczone.Count > 0 Then
+            Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_TBL_Zaznaczen") = Tbl_Zaznaczone
             Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Powrot") = False
             Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Edycja") = False
             ' The "(NOWE)" marker in the button text, set in Page_Load, is the only thing that
@@ -662,7 +662,7 @@ Public Class Cennik_Mobile
     Protected Sub Button_DodajNowe_Click(sender As Object, e As EventArgs) Handles Button_DodajNowe.Click
 
         ' Same collection as Button_Dodaj_Do_Biezacego_Click, but it always targets a new order.
-        Dim _ArrayList As New System.Collections.ArrayList
+        Dim Tbl_Zaznaczone As New System.Collections.ArrayList
 
         Dim pom_Index_kolumny_ID As Integer = -1
         For Each pom_column As DataControlField In Me.GridViewProduktyKafelki.Columns
@@ -675,16 +675,16 @@ Public Class Cennik_Mobile
         For Each pom_GridViewRow As GridViewRow In Me.GridViewProduktyKafelki.Rows
             Try
                 Dim pom_TextBox As TextBox = CType(pom_GridViewRow.Cells(0).FindControl("txtRow"), TextBox)
-                Dim pom_Row As Double = pom_TextBox.Text
-                If pom_Row > 0 Then
-                    _ArrayList.Add(New Double() {pom_Row, CInt(pom_GridViewRow.Cells(pom_Index_kolumny_ID).Text), 0})
+                Dim pom_Ilosc As Double = pom_TextBox.Text
+                If pom_Ilosc > 0 Then
+                    Tbl_Zaznaczone.Add(New Double() {pom_Ilosc, CInt(pom_GridViewRow.Cells(pom_Index_kolumny_ID).Text), 0})
                 End If
             Catch ex As Exception
             End Try
         Next
 
-        If _ArrayList.Count > 0 Then
-            Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_TBL_Zaznaczen") = _ArrayList
+        If Tbl_Zaznaczone.Count > 0 Then
+            Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_TBL_Zaznaczen") = Tbl_Zaznaczone
             Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Powrot") = False
             Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Edycja") = False
             Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Numer_Zamowienia") = "NOWE"
@@ -727,7 +727,7 @@ Public Class Cennik_Mobile
         Session(Session.SessionID.ToString & "Cennik_Pokaz_Dostawcow") = CheckBox_Pokaz_Dostawce.Checked
         Session(Session.SessionID.ToString & "Cennik_Load") = True
         Tbl_Cennik_Dostawcy_Zaznaczone = New ArrayList
-        Tbl_Cennik_Dostawcy_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy = New ArrayList
         Session(Session.SessionID.ToString & "Cennik_Towary_Szukaj") = TextBox_Szukaj.Text.Trim
         Response.Redirect("~/Cennik_Mobile.aspx")
     End Sub
@@ -736,7 +736,7 @@ Public Class Cennik_Mobile
         Session(Session.SessionID.ToString & "Cennik_Pokaz_Producentow") = CheckBox_Pokaz_Producentow.Checked
         Session(Session.SessionID.ToString & "Cennik_Load") = True
         Tbl_Cennik_Producenci_Zaznaczone = New ArrayList
-        Tbl_Cennik_Producenci_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Producenci_Zaznaczone_Indeksy = New ArrayList
         Session(Session.SessionID.ToString & "Cennik_Towary_Szukaj") = TextBox_Szukaj.Text.Trim
         Response.Redirect("~/Cennik_Mobile.aspx")
     End Sub
@@ -833,9 +833,9 @@ Public Class Cennik_Mobile
         ' Select-all puts every producer in both lists. Cennik_Odswiez_Click then saves only the
         ' groups and the search, and reloads.
         Tbl_Cennik_Producenci_Zaznaczone = New ArrayList
-        Tbl_Cennik_Producenci_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Producenci_Zaznaczone_Indeksy = New ArrayList
         If Me.CheckBoxList_Producenci.Items.Count > 0 Then
-            Pom_Cennik_Producenci_Zaznaczone2(Me.CheckBoxList_Producenci)
+            Pom_Cennik_Producenci_Zaznacz_Wszystkie(Me.CheckBoxList_Producenci)
         End If
         Session(Session.SessionID.ToString & "Cennik_Towary_Szukaj") = Me.TextBox_Szukaj.Text.Trim()
 
@@ -844,7 +844,7 @@ Public Class Cennik_Mobile
 
     Protected Sub ImageButton_Producenci_Odznacz_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Producenci_Odznacz.Click
         Tbl_Cennik_Producenci_Zaznaczone = New ArrayList
-        Tbl_Cennik_Producenci_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Producenci_Zaznaczone_Indeksy = New ArrayList
         Session(Session.SessionID.ToString & "Cennik_Towary_Szukaj") = Me.TextBox_Szukaj.Text.Trim()
 
         Call Cennik_Odswiez_Click()
@@ -852,7 +852,7 @@ Public Class Cennik_Mobile
 
     Protected Sub ImageButton_Producenci_Odswiez_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Producenci_Odswiez.Click
         Tbl_Cennik_Producenci_Zaznaczone = New ArrayList
-        Tbl_Cennik_Producenci_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Producenci_Zaznaczone_Indeksy = New ArrayList
         ' Saves the currently ticked producers before the reload.
         Pom_Cennik_Producenci_Zaznaczone(Me.CheckBoxList_Producenci)
 
@@ -861,9 +861,9 @@ Public Class Cennik_Mobile
 
     Protected Sub ImageButton_Dostawcy_Zaznacz_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Dostawcy_Zaznacz.Click
         Tbl_Cennik_Dostawcy_Zaznaczone = New ArrayList
-        Tbl_Cennik_Dostawcy_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy = New ArrayList
         If Me.CheckBoxList_Dostawcy.Items.Count > 0 Then
-            Pom_Cennik_Dostawcy_Zaznaczone2(Me.CheckBoxList_Dostawcy)
+            Pom_Cennik_Dostawcy_Zaznacz_Wszystkie(Me.CheckBoxList_Dostawcy)
         End If
         Session(Session.SessionID.ToString & "Cennik_Towary_Szukaj") = Me.TextBox_Szukaj.Text.Trim()
 
@@ -872,7 +872,7 @@ Public Class Cennik_Mobile
 
     Protected Sub ImageButton_Dostawcy_Odznacz_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Dostawcy_Odznacz.Click
         Tbl_Cennik_Dostawcy_Zaznaczone = New ArrayList
-        Tbl_Cennik_Dostawcy_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy = New ArrayList
         Session(Session.SessionID.ToString & "Cennik_Towary_Szukaj") = Me.TextBox_Szukaj.Text.Trim()
 
         Call Cennik_Odswiez_Click()
@@ -880,7 +880,7 @@ Public Class Cennik_Mobile
 
     Protected Sub ImageButton_Dostawcy_Odswiez_Click(sender As Object, e As ImageClickEventArgs) Handles ImageButton_Dostawcy_Odswiez.Click
         Tbl_Cennik_Dostawcy_Zaznaczone = New ArrayList
-        Tbl_Cennik_Dostawcy_Zaznaczone2 = New ArrayList
+        Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy = New ArrayList
         ' Saves the currently ticked suppliers before the reload.
         Pom_Cennik_Dostawcy_Zaznaczone(Me.CheckBoxList_Dostawcy)
 
@@ -894,7 +894,7 @@ Public Class Cennik_Mobile
 
         If Me.TreeView_Grupy.Nodes.Count > 0 Then
             For Each pom_node As TreeNode In Me.TreeView_Grupy.Nodes
-                Pom_Cennik_Grupy_Zaznaczone2(pom_node)
+                Pom_Cennik_Grupy_Zaznacz_Wszystkie(pom_node)
             Next
         End If
 

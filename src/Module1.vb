@@ -25,9 +25,9 @@ Module Module1
 
     Public Tbl_Cennik_Grupy_Zaznaczone As New ArrayList
     Public Tbl_Cennik_Producenci_Zaznaczone As New ArrayList
-    Public Tbl_Cennik_Producenci_Zaznaczone2 As New ArrayList
+    Public Tbl_Cennik_Producenci_Zaznaczone_Indeksy As New ArrayList
     Public Tbl_Cennik_Dostawcy_Zaznaczone As New ArrayList
-    Public Tbl_Cennik_Dostawcy_Zaznaczone2 As New ArrayList
+    Public Tbl_Cennik_Dostawcy_Zaznaczone_Indeksy As New ArrayList
 
     Public pom_id_mag_domyslny As Integer = -1
 

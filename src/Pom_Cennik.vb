@@ -11,7 +11,7 @@ Public Module Pom_Cennik
 
         ' Placeholders such as "StMag as [Stan.mag.]", "DOST as [Dostepność]", Cde, Cdo, Ck and
         ' cRk in this list are replaced below by real expressions.
-        Dim Cennik_Towary_Szukaj As String = _form.Session(_form.Session.SessionID.ToString & "Użytkownik_Kolumny") & IIf(_form.Session(_form.Session.SessionID.ToString & "Użytkownik_Kolumny").ToString.Trim <> "", " , ", "") & " twr_opis as [pom_twr_opis], twr_twrid as [ID], twr_twrid "
+        Dim pom_Lista_Kolumn As String = _form.Session(_form.Session.SessionID.ToString & "Użytkownik_Kolumny") & IIf(_form.Session(_form.Session.SessionID.ToString & "Użytkownik_Kolumny").ToString.Trim <> "", " , ", "") & " twr_opis as [pom_twr_opis], twr_twrid as [ID], twr_twrid "
         Dim pom_Grupy_Optima As String = "CDN.Towary RIGHT OUTER JOIN CDN.TwrGrupy ON CDN.Towary.Twr_TwrId = CDN.TwrGrupy.TwG_GIDNumer"
 
         Dim pom_Szukaj As String = ""
@@ -106,7 +106,7 @@ Public Module Pom_Cennik
                     pom_Mag_select = pom_Mag_select & IIf(pom_Mag_select.Trim <> "", " , ", "") & pom_Mag_query_ile & " as [Mag. " & pom_Mag_ID_symbol & "]"
                 Next
                 ' The placeholder must match the user column text exactly, including the alias.
-                Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("StMag as [Stan.mag.]", pom_Mag_select)
+                pom_Lista_Kolumn = pom_Lista_Kolumn.Replace("StMag as [Stan.mag.]", pom_Mag_select)
             End If
         Catch ex As Exception
             GenerujDokumenty._writeFileLOG("BŁĄD => Oddaj_Cennik [StMag] (_zerowe: " & _zerowe & ", ile_pokazac: " & ile_pokazac & ", _magazyny: " & _magazyny & ") " & vbNewLine & "BŁĄD: " & ex.Message, GenerujDokumenty._GarlaTo_WS_Optima)
@@ -122,8 +122,8 @@ Public Module Pom_Cennik
                     Zapisz_KNF("Dostepnosc_Ilosc_Srednio", "1-999", True)
                     pom_zakres_txt = Oddaj_KNF("Dostepnosc_Ilosc_Srednio")
                 End If
-                Dim pom_zakres_do_1 As String = pom_zakres_txt.Split("-")(0)
-                Dim pom_zakres_od_999 As String = pom_zakres_txt.Split("-")(1)
+                Dim pom_zakres_od As String = pom_zakres_txt.Split("-")(0)
+                Dim pom_zakres_do As String = pom_zakres_txt.Split("-")(1)
 
                 Dim pom_Dostepnosc_pom As String = ""
                 Dim pom_Dostepnosc_pom_MagD() As DataRow = pom_Mag.Select("Mag_MagID=" & IIf(_magazyny.Trim <> "", pom_Mag_pom(0), pom_id_mag_domyslny))
@@ -131,15 +131,15 @@ Public Module Pom_Cennik
                 ' The middle band is tested first. With "1-999", 1..999 gives 'średnio', and
                 ' "BETWEEN 1 AND 0" never matches. With "5-50", 1..4 shows the exact count, 5..50
                 ' 'średnio', 0 or less 'brak', and more than 50 'dużo'.
-                Dim pom_Dostepnosc_pom_Mag_query As String = " ISNULL ((SELECT CASE WHEN isnull(TwI_Dostepne, 0) BETWEEN " & pom_zakres_do_1 & " AND " & pom_zakres_od_999 & " THEN 'średnio' WHEN isnull(TwI_Dostepne, 0) BETWEEN 1 AND " & pom_zakres_do_1 - 1 & " THEN cast(isnull(TwI_Dostepne, 0) as nvarchar) WHEN isnull(TwI_Dostepne, 0) <= 0 THEN 'brak' ELSE 'dużo' END AS Expr1 FROM dbo.JK_Dostepne_MAG_TWR(GETDATE()," & IIf(_magazyny.Trim <> "", pom_Mag_pom(0), pom_id_mag_domyslny) & ", Twr_TwrID) AS JK_Dostepne_MAG_TWR_1), 'brak') "
+                Dim pom_Dostepnosc_pom_Mag_query As String = " ISNULL ((SELECT CASE WHEN isnull(TwI_Dostepne, 0) BETWEEN " & pom_zakres_od & " AND " & pom_zakres_do & " THEN 'średnio' WHEN isnull(TwI_Dostepne, 0) BETWEEN 1 AND " & pom_zakres_od - 1 & " THEN cast(isnull(TwI_Dostepne, 0) as nvarchar) WHEN isnull(TwI_Dostepne, 0) <= 0 THEN 'brak' ELSE 'dużo' END AS Expr1 FROM dbo.JK_Dostepne_MAG_TWR(GETDATE()," & IIf(_magazyny.Trim <> "", pom_Mag_pom(0), pom_id_mag_domyslny) & ", Twr_TwrID) AS JK_Dostepne_MAG_TWR_1), 'brak') "
                 pom_Dostepnosc_pom = pom_Dostepnosc_pom_Mag_query & " as [Dost.gł. " & pom_Dostepnosc_pom_Mag_symbol & "]"
                 For pom_cnt As Integer = 1 To pom_Mag_pom.Length - 1
-                    Dim pom_Dostepnosc_pom_Mag_query_ile As String = " ISNULL ((SELECT CASE WHEN isnull(TwI_Dostepne, 0) BETWEEN " & pom_zakres_do_1 & " AND " & pom_zakres_od_999 & " THEN 'średnio' WHEN isnull(TwI_Dostepne, 0) BETWEEN 1 AND " & pom_zakres_do_1 - 1 & " THEN cast(isnull(TwI_Dostepne, 0) as nvarchar) WHEN isnull(TwI_Dostepne, 0) <= 0 THEN 'brak' ELSE 'dużo' END AS Expr1 FROM dbo.JK_Dostepne_MAG_TWR(GETDATE()," & pom_Mag_pom(pom_cnt) & ", Twr_TwrID) AS JK_Dostepne_MAG_TWR_1), 'brak') "
+                    Dim pom_Dostepnosc_pom_Mag_query_ile As String = " ISNULL ((SELECT CASE WHEN isnull(TwI_Dostepne, 0) BETWEEN " & pom_zakres_od & " AND " & pom_zakres_do & " THEN 'średnio' WHEN isnull(TwI_Dostepne, 0) BETWEEN 1 AND " & pom_zakres_od - 1 & " THEN cast(isnull(TwI_Dostepne, 0) as nvarchar) WHEN isnull(TwI_Dostepne, 0) <= 0 THEN 'brak' ELSE 'dużo' END AS Expr1 FROM dbo.JK_Dostepne_MAG_TWR(GETDATE()," & pom_Mag_pom(pom_cnt) & ", Twr_TwrID) AS JK_Dostepne_MAG_TWR_1), 'brak') "
                     Dim pom_Dostepnosc_MagD() As DataRow = pom_Mag.Select("Mag_MagID=" & pom_Mag_pom(pom_cnt))
                     Dim pom_Dostepnosc_pom_Mag_symbol2 As String = pom_Dostepnosc_MagD(0)("Mag_Symbol")
                     pom_Dostepnosc_pom = pom_Dostepnosc_pom & IIf(pom_Dostepnosc_pom.Trim <> "", " , ", "") & pom_Dostepnosc_pom_Mag_query_ile & " as [Dost. " & pom_Dostepnosc_pom_Mag_symbol2 & "]"
                 Next
-                Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("DOST as [Dostepność]", pom_Dostepnosc_pom)
+                pom_Lista_Kolumn = pom_Lista_Kolumn.Replace("DOST as [Dostepność]", pom_Dostepnosc_pom)
             End If
         Catch ex As Exception
             GenerujDokumenty._writeFileLOG("BŁĄD => Oddaj_Cennik [DOST] (_zerowe: " & _zerowe & ", ile_pokazac: " & ile_pokazac & ", _magazyny: " & _magazyny & ") " & vbNewLine & "BŁĄD: " & ex.Message, GenerujDokumenty._GarlaTo_WS_Optima)
@@ -152,7 +152,7 @@ Public Module Pom_Cennik
                 ' Every occurrence of the text "Cde" in the select list is replaced. No other
                 ' column expression may contain it. min() is needed because the price is not in
                 ' the GROUP BY.
-                Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("Cde", "min(Cde1.TwC_Wartosc)")
+                pom_Lista_Kolumn = pom_Lista_Kolumn.Replace("Cde", "min(Cde1.TwC_Wartosc)")
                 pom_Grupy_Optima = pom_Grupy_Optima & " INNER JOIN CDN.TwrCeny AS Cde1 ON CDN.Towary.Twr_TwrId = Cde1.TwC_TwrID INNER JOIN CDN.DefCeny ON Cde1.TwC_TwCNumer = CDN.DefCeny.DfC_Lp "
                 Dim pom_Cena As DataTable = Tabela_Select_local("DfC_DfCId", "CDN.DefCeny", "(DfC_Nazwa = N'" & Oddaj_KNF("Cena_Detaliczna").ToString.Trim.Replace("'", "''") & "')", "", "FIRMA")
                 ' Filters on the price type whose name is set by Cena_Detaliczna. If no such type
@@ -167,7 +167,7 @@ Public Module Pom_Cennik
         Try
             If InStr(pom, "Cdo,") > 0 Then
                 pom = pom.Replace("Cdo,", "")
-                Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("Cdo", "min(Cdo1.TwC_Wartosc)")
+                pom_Lista_Kolumn = pom_Lista_Kolumn.Replace("Cdo", "min(Cdo1.TwC_Wartosc)")
                 pom_Grupy_Optima = pom_Grupy_Optima & " INNER JOIN CDN.TwrCeny AS Cdo1 ON CDN.Towary.Twr_TwrId = Cdo1.TwC_TwrID AND CDN.Towary.Twr_TwCNumer = Cdo1.TwC_TwCNumer "
             End If
         Catch ex As Exception
@@ -189,19 +189,19 @@ Public Module Pom_Cennik
                 ' when both columns are chosen.
                 If pom_Cena_knt_ceny.Rows(0)("Knt_Ceny") <> 0 Then
                     pom = pom.Replace("Ck,", "")
-                    Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("Ck", "min(Ck1.TwC_Wartosc)")
+                    pom_Lista_Kolumn = pom_Lista_Kolumn.Replace("Ck", "min(Ck1.TwC_Wartosc)")
                     pom_Grupy_Optima = pom_Grupy_Optima & " INNER JOIN CDN.TwrCeny AS Ck1 ON CDN.Towary.Twr_TwrId = Ck1.TwC_TwrID INNER JOIN CDN.Kontrahenci ON Ck1.TwC_TwCNumer = CDN.Kontrahenci.Knt_Ceny "
                     pom_zapytanie_add = pom_zapytanie_add & " Knt_KntID = " & pom_Knt_ID & " and "
                 Else
                     pom = pom.Replace("Ck,", "")
-                    Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("Ck", "min(Cdo2.TwC_Wartosc)")
+                    pom_Lista_Kolumn = pom_Lista_Kolumn.Replace("Ck", "min(Cdo2.TwC_Wartosc)")
                     pom_Grupy_Optima = pom_Grupy_Optima & " INNER JOIN CDN.TwrCeny AS Cdo2 ON CDN.Towary.Twr_TwrId = Cdo2.TwC_TwrID AND CDN.Towary.Twr_TwCNumer = Cdo2.TwC_TwCNumer "
                 End If
             End If
 
             If InStr(pom, "cRk,") > 0 Then
                 pom = pom.Replace("cRk,", "")
-                Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("cRk", "min( dbo.JK_CenaPoRabacie(" & pom_Cena_knt_ceny.Rows(0)("knt_kntid") & ",Twr_TwrID, " & pom_Cena_knt_ceny.Rows(0)("Knt_Ceny") & " ,twr_stawka) )")
+                pom_Lista_Kolumn = pom_Lista_Kolumn.Replace("cRk", "min( dbo.JK_CenaPoRabacie(" & pom_Cena_knt_ceny.Rows(0)("knt_kntid") & ",Twr_TwrID, " & pom_Cena_knt_ceny.Rows(0)("Knt_Ceny") & " ,twr_stawka) )")
 
             End If
         Catch ex As Exception
@@ -220,7 +220,7 @@ Public Module Pom_Cennik
         pom = pom.Replace("Z_d,", "")
         ' Only these three spacings of the photo column are removed. Any other spacing would leave
         ' it in the select.
-        Cennik_Towary_Szukaj = Cennik_Towary_Szukaj.Replace("Z_d as [Zdjęcie]  ,", "").Replace("Z_d as [Zdjęcie],", "").Replace("Z_d as [Zdjęcie] ,", "")
+        pom_Lista_Kolumn = pom_Lista_Kolumn.Replace("Z_d as [Zdjęcie]  ,", "").Replace("Z_d as [Zdjęcie],", "").Replace("Z_d as [Zdjęcie] ,", "")
         ' This filter always looks at the default warehouse, whatever _magazyny holds. Goods with
         ' nothing available there are left out unless _zerowe is set.
         Dim pom_DOST As String = " ( ISNULL((SELECT sum(TwI_Dostepne) FROM dbo.JK_Dostepne_MAG_TWR(GETDATE()," & pom_id_mag_domyslny & ", Twr_TwrID) AS JK_Dostepne_TWR_1), 0) > 0 ) and "
@@ -263,7 +263,7 @@ Public Module Pom_Cennik
 
         Try
             ' ile_pokazac = -1 means no limit. Any other value becomes TOP (n).
-            Dim pom_top As String = IIf(ile_pokazac = -1, "", " top (" & ile_pokazac & ") ") & Cennik_Towary_Szukaj
+            Dim pom_top As String = IIf(ile_pokazac = -1, "", " top (" & ile_pokazac & ") ") & pom_Lista_Kolumn
 
             ' The photo-only filter applies only when all three session flags are True. It keeps
             ' goods having a binary attribute of the given photo attribute id.
@@ -286,10 +286,10 @@ Public Module Pom_Cennik
 
             ' The columns Nazwa, kod and pom_twr_opis must exist in the result, or this throws, is
             ' logged and Nothing is returned. AcceptChanges leaves the edited rows unmodified.
-            For Each lek As DataRow In pom_Towary2.Rows
-                lek.Item("Nazwa") = lek.Item("Nazwa").ToString.Replace("Ó", "O").Replace("ó", "o")
-                lek.Item("kod") = lek.Item("kod").ToString.Replace("Ó", "O").Replace("ó", "o")
-                lek.Item("pom_twr_opis") = lek.Item("pom_twr_opis").ToString.Replace("Ó", "O").Replace("ó", "o")
+            For Each Wiersz As DataRow In pom_Towary2.Rows
+                Wiersz.Item("Nazwa") = Wiersz.Item("Nazwa").ToString.Replace("Ó", "O").Replace("ó", "o")
+                Wiersz.Item("kod") = Wiersz.Item("kod").ToString.Replace("Ó", "O").Replace("ó", "o")
+                Wiersz.Item("pom_twr_opis") = Wiersz.Item("pom_twr_opis").ToString.Replace("Ó", "O").Replace("ó", "o")
                 pom_Towary2.AcceptChanges()
             Next
             Return pom_Towary2
@@ -338,11 +338,11 @@ Public Module Pom_Cennik
                             Kontrolka_Panel.Controls.Add(pom_img_dodatkowa)
                             ' An arrow goes between photos, never after the last one.
                             If pom_DAB.Rows.Count > 1 And i < pom_DAB.Rows.Count Then
-                                Dim pom_img_iksk As New System.Web.UI.WebControls.Image
-                                pom_img_iksk.ID = "S_" & pom_foto
-                                pom_img_iksk.Attributes.Add("style", "height:auto;  width:20px; max-width:20px;   ")
-                                pom_img_iksk.ImageUrl = "Resources\W_Prawo_szare.png"
-                                Kontrolka_Panel.Controls.Add(pom_img_iksk)
+                                Dim pom_img_strzalka As New System.Web.UI.WebControls.Image
+                                pom_img_strzalka.ID = "S_" & pom_foto
+                                pom_img_strzalka.Attributes.Add("style", "height:auto;  width:20px; max-width:20px;   ")
+                                pom_img_strzalka.ImageUrl = "Resources\W_Prawo_szare.png"
+                                Kontrolka_Panel.Controls.Add(pom_img_strzalka)
                             End If
                         Next
                         If pom_DAB.Rows.Count > 1 Then
