@@ -271,8 +271,8 @@ Module GenerujDokumenty
     Public Function Dodaj_Dokument(ByVal _Czy_Demo As Boolean, ByVal Kontrahent_Kod_Optima As String, ByVal Numer_Dokumentu As String, ByVal Pozycje_Dokumentu As ArrayList) As String
 
 
-        Dim pom_0 As String = Numer_Dokumentu
-        Dim _temp As String
+        Dim _Wynik As String = Numer_Dokumentu
+        Dim _Komunikat As String
 
         '**************************
         If _Licencja_Text_local = "Licencja wygasła!" Then
@@ -284,9 +284,9 @@ Module GenerujDokumenty
         Dim Numerator As OP_KASBOLib.Numerator
         Dim pom_obj
         Try
-            _temp = JK_CDN_LogowanieAutomatyczne()
+            _Komunikat = JK_CDN_LogowanieAutomatyczne()
 
-            If _temp.Trim = "" Then
+            If _Komunikat.Trim = "" Then
 
                 Sesja = Login.CreateSession
                 Faktury = Sesja.CreateObject("CDN.DokumentyHaMag")
@@ -330,27 +330,27 @@ Module GenerujDokumenty
 
                 Dodaj_Pozycje_Faktury(Faktura, Pozycje_Dokumentu)
 
-                _temp = Zapis_Sesji()
-                If _temp.Trim = "" Then
+                _Komunikat = Zapis_Sesji()
+                If _Komunikat.Trim = "" Then
                     ' Read after the save so the full number is the one assigned on saving.
-                    pom_0 = Faktura.NumerPelny
+                    _Wynik = Faktura.NumerPelny
                 Else
-                    pom_0 = _temp
+                    _Wynik = _Komunikat
                 End If
 
 
             Else
-                pom_0 = _temp
+                _Wynik = _Komunikat
             End If
 
         Catch ex As Exception
-            pom_0 = "BŁĄD => Dodaj_Dokument (" & ex.Message & ")"
+            _Wynik = "BŁĄD => Dodaj_Dokument (" & ex.Message & ")"
             _writeFileLOG("BŁĄD => Dodaj_Dokument (" & ex.Message & ")", _GarlaTo_WS_Optima)
 
         End Try
         Wylogowanie()
 
-        Return pom_0
+        Return _Wynik
     End Function
 
     ''' <summary>

@@ -145,65 +145,65 @@ Public Class Zamowienia
             Dim DATATABELA = Tabela_Select_local(Select_, Zrodlo_, Where_ & IIf(Not Where_.Trim = "", " AND ", "") & " (TraNag.TrN_NumerPelny like '" & Oddaj_KNF("Symbol_dokumentu_RO") & "%') and (TraNag.TrN_TypDokumentu = 308) and Knt_KntID = '" & Convert.ToString(Session(Session.SessionID.ToString & "Aktualny_Klient_ID")).Replace("'", "''") & "'", Order_.Trim, "Firma")
 
 
-            Dim koloo As BoundField
-            Dim kolo2 As New System.Web.UI.WebControls.ButtonField
-            kolo2.ButtonType = System.Web.UI.WebControls.ButtonType.Button
-            kolo2.ItemStyle.Width = 20
-            kolo2.Text = "E"
-            kolo2.CommandName = "E"
-            GridView_Zamowienia.Columns.Add(kolo2)
+            Dim Kolumna As BoundField
+            Dim Kolumna_Przycisk As New System.Web.UI.WebControls.ButtonField
+            Kolumna_Przycisk.ButtonType = System.Web.UI.WebControls.ButtonType.Button
+            Kolumna_Przycisk.ItemStyle.Width = 20
+            Kolumna_Przycisk.Text = "E"
+            Kolumna_Przycisk.CommandName = "E"
+            GridView_Zamowienia.Columns.Add(Kolumna_Przycisk)
             GridView_Zamowienia.Columns(GridView_Zamowienia.Columns.Count - 1).ItemStyle.HorizontalAlign = HorizontalAlign.Center
             GridView_Zamowienia.Columns(GridView_Zamowienia.Columns.Count - 1).ItemStyle.Width = 20
-            kolo2 = New System.Web.UI.WebControls.ButtonField
-            kolo2.ButtonType = System.Web.UI.WebControls.ButtonType.Button
-            kolo2.ItemStyle.Width = 20
-            kolo2.Text = "P"
-            kolo2.CommandName = "P"
-            GridView_Zamowienia.Columns.Add(kolo2)
+            Kolumna_Przycisk = New System.Web.UI.WebControls.ButtonField
+            Kolumna_Przycisk.ButtonType = System.Web.UI.WebControls.ButtonType.Button
+            Kolumna_Przycisk.ItemStyle.Width = 20
+            Kolumna_Przycisk.Text = "P"
+            Kolumna_Przycisk.CommandName = "P"
+            GridView_Zamowienia.Columns.Add(Kolumna_Przycisk)
             GridView_Zamowienia.Columns(GridView_Zamowienia.Columns.Count - 1).ItemStyle.HorizontalAlign = HorizontalAlign.Center
             GridView_Zamowienia.Columns(GridView_Zamowienia.Columns.Count - 1).ItemStyle.Width = 20
             For Each kol As DataColumn In DATATABELA.Columns
                 If kol.DataType.Name = "Boolean" Then
 
-                    Dim kolo3 As New System.Web.UI.WebControls.CheckBoxField
-                    kolo3.HeaderText = kol.ColumnName
-                    kolo3.DataField = kol.ColumnName
-                    kolo3.SortExpression = kol.ColumnName
-                    GridView_Zamowienia.Columns.Add(kolo3)
+                    Dim Kolumna_CheckBox As New System.Web.UI.WebControls.CheckBoxField
+                    Kolumna_CheckBox.HeaderText = kol.ColumnName
+                    Kolumna_CheckBox.DataField = kol.ColumnName
+                    Kolumna_CheckBox.SortExpression = kol.ColumnName
+                    GridView_Zamowienia.Columns.Add(Kolumna_CheckBox)
                 ElseIf kol.DataType.Name = "Decimal" Then
 
-                    koloo = New System.Web.UI.WebControls.BoundField
-                    koloo.DataFormatString = "{0:N}"
-                    koloo.ItemStyle.HorizontalAlign = HorizontalAlign.Center
-                    koloo.HeaderText = kol.ColumnName
-                    koloo.DataField = kol.ColumnName
-                    koloo.SortExpression = kol.ColumnName
-                    GridView_Zamowienia.Columns.Add(koloo)
+                    Kolumna = New System.Web.UI.WebControls.BoundField
+                    Kolumna.DataFormatString = "{0:N}"
+                    Kolumna.ItemStyle.HorizontalAlign = HorizontalAlign.Center
+                    Kolumna.HeaderText = kol.ColumnName
+                    Kolumna.DataField = kol.ColumnName
+                    Kolumna.SortExpression = kol.ColumnName
+                    GridView_Zamowienia.Columns.Add(Kolumna)
                 Else
-                    koloo = New System.Web.UI.WebControls.BoundField
-                    koloo.HeaderText = kol.ColumnName
-                    koloo.DataField = kol.ColumnName
-                    koloo.SortExpression = kol.ColumnName
-                    GridView_Zamowienia.Columns.Add(koloo)
+                    Kolumna = New System.Web.UI.WebControls.BoundField
+                    Kolumna.HeaderText = kol.ColumnName
+                    Kolumna.DataField = kol.ColumnName
+                    Kolumna.SortExpression = kol.ColumnName
+                    GridView_Zamowienia.Columns.Add(Kolumna)
                 End If
             Next
 
-            kolo2 = New System.Web.UI.WebControls.ButtonField
-            kolo2.ButtonType = System.Web.UI.WebControls.ButtonType.Button
-            kolo2.ItemStyle.Width = 20
-            kolo2.Text = "U"
-            kolo2.CommandName = "U"
-            GridView_Zamowienia.Columns.Add(kolo2)
+            Kolumna_Przycisk = New System.Web.UI.WebControls.ButtonField
+            Kolumna_Przycisk.ButtonType = System.Web.UI.WebControls.ButtonType.Button
+            Kolumna_Przycisk.ItemStyle.Width = 20
+            Kolumna_Przycisk.Text = "U"
+            Kolumna_Przycisk.CommandName = "U"
+            GridView_Zamowienia.Columns.Add(Kolumna_Przycisk)
             GridView_Zamowienia.Columns(GridView_Zamowienia.Columns.Count - 1).ItemStyle.HorizontalAlign = HorizontalAlign.Center
             GridView_Zamowienia.Columns(GridView_Zamowienia.Columns.Count - 1).ItemStyle.Width = 20
 
             If Session(Session.SessionID.ToString & "Użytkownik_Zatwierdza") = True Then
-                kolo2 = New System.Web.UI.WebControls.ButtonField
-                kolo2.ButtonType = System.Web.UI.WebControls.ButtonType.Button
-                kolo2.ItemStyle.Width = 20
-                kolo2.Text = "Z"
-                kolo2.CommandName = "Z"
-                GridView_Zamowienia.Columns.Add(kolo2)
+                Kolumna_Przycisk = New System.Web.UI.WebControls.ButtonField
+                Kolumna_Przycisk.ButtonType = System.Web.UI.WebControls.ButtonType.Button
+                Kolumna_Przycisk.ItemStyle.Width = 20
+                Kolumna_Przycisk.Text = "Z"
+                Kolumna_Przycisk.CommandName = "Z"
+                GridView_Zamowienia.Columns.Add(Kolumna_Przycisk)
             End If
 
             ' This styles whichever column is last: Z when it was added, otherwise U again.
@@ -228,21 +228,21 @@ Public Class Zamowienia
 
         Dim Id_dokumentu As Integer = -1
 
-        Dim DOkumntes As Boolean = False
+        Dim Dokument_Bufor As Boolean = False
 
         Try
             ' Header sort links also raise RowCommand, with the sort expression as the argument.
-            ' CInt then throws, the catch keeps Id_dokumentu at -1 and DOkumntes False, and no
+            ' CInt then throws, the catch keeps Id_dokumentu at -1 and Dokument_Bufor False, and no
             ' Case below matches.
-            Dim IDB As Integer = CInt(e.CommandArgument)
-            Dim Wies_ As System.Web.UI.WebControls.DataControlFieldCell
-            For Each Wies_ In Me.GridView_Zamowienia.Rows(IDB).Cells
-                If Wies_.ContainingField.HeaderText = "ID" Then
-                    Id_dokumentu = CInt(Wies_.Text)
+            Dim Nr_Wiersza As Integer = CInt(e.CommandArgument)
+            Dim Komorka As System.Web.UI.WebControls.DataControlFieldCell
+            For Each Komorka In Me.GridView_Zamowienia.Rows(Nr_Wiersza).Cells
+                If Komorka.ContainingField.HeaderText = "ID" Then
+                    Id_dokumentu = CInt(Komorka.Text)
                 End If
-                If Wies_.ContainingField.HeaderText = "Stan" Then
-                    If Wies_.Text.Trim.ToUpper = "BUFOR" Then
-                        DOkumntes = True
+                If Komorka.ContainingField.HeaderText = "Stan" Then
+                    If Komorka.Text.Trim.ToUpper = "BUFOR" Then
+                        Dokument_Bufor = True
                     End If
                 End If
             Next
@@ -250,7 +250,7 @@ Public Class Zamowienia
         End Try
         Session(Session.SessionID.ToString & "Zamowienia_Load") = True
         ' This is set for every command. When the Stan lookup fails it becomes True.
-        Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Numer_Zamowienia_Nie_Bufor") = Not DOkumntes
+        Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Numer_Zamowienia_Nie_Bufor") = Not Dokument_Bufor
         ' E and P differ only in the Podglad flag. Z and U also pass whether the order is
         ' buffered. Cells(2) is the Dokument column.
         Select Case e.CommandName
@@ -280,7 +280,7 @@ Public Class Zamowienia
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Zatwierdz") = True
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Load") = True
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Numer_Zamowienia") = Me.GridView_Zamowienia.Rows(CInt(e.CommandArgument)).Cells(2).Text
-                Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Dokument_Bufor") = DOkumntes
+                Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Dokument_Bufor") = Dokument_Bufor
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Powrot") = True
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Zamowienie_ID") = Id_dokumentu
 
@@ -293,7 +293,7 @@ Public Class Zamowienia
 
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Load") = True
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Numer_Zamowienia") = Me.GridView_Zamowienia.Rows(CInt(e.CommandArgument)).Cells(2).Text
-                Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Dokument_Bufor") = DOkumntes
+                Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Dokument_Bufor") = Dokument_Bufor
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Powrot") = True
                 Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Zamowienie_ID") = Id_dokumentu
                 Response.Redirect("~/Zamowienia_Szczegoly.aspx")

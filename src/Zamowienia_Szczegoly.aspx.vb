@@ -163,15 +163,15 @@ Partial Public Class Zamowienia_Szczegoly
         "TrE_TwrOpis as [Uwagi], " +
         "TrE_TrEID as [ID] "
 
-        Dim Pola_wybrane_2 As String =
+        Dim Pola_naglowka As String =
             "TrN_DataWys, Trn_Opis,  " +
             "Trn_razemNetto as [Netto], Trn_razemBrutto - Trn_razemNetto as [VAT], Trn_razemBrutto as [Brutto] "
 
-        Dim SKAD As String = "" +
+        Dim SKAD As String =
         "CDN.TraElem " +
         "INNER JOIN CDN.TraNag " +
         "ON CDN.TraElem.TrE_TrNId = CDN.TraNag.TrN_TrNID"
-        Dim SKAD_2 As String = "" +
+        Dim SKAD_naglowka As String =
         "CDN.TraNag "
 
         Dim SORT As String = ""
@@ -194,8 +194,8 @@ Partial Public Class Zamowienia_Szczegoly
         End If
 
         ' Quotes in the order number are doubled so it stays inside the string literal.
-        Dim GridView_Zamowienia_Pozycje As DataTable = Tabela_Select_local(Pola_wybrane, SKAD, "   TrN_NumerPelny = '" + Replace(numer_zamowienia, "'", "''") + "'", SORT.Trim + " " + SORT_kierunek, "Firma")
-        Dim GridView_Zamowienia_Naglowek As DataTable = Tabela_Select_local(Pola_wybrane_2, SKAD_2, "   TrN_NumerPelny = '" + Replace(numer_zamowienia, "'", "''") + "'", "", "Firma")
+        Dim Zamowienie_Pozycje As DataTable = Tabela_Select_local(Pola_wybrane, SKAD, "   TrN_NumerPelny = '" + Replace(numer_zamowienia, "'", "''") + "'", SORT.Trim + " " + SORT_kierunek, "Firma")
+        Dim Zamowienie_Naglowek As DataTable = Tabela_Select_local(Pola_naglowka, SKAD_naglowka, "   TrN_NumerPelny = '" + Replace(numer_zamowienia, "'", "''") + "'", "", "Firma")
 
         Dim Netto_razem As String = ""
         Dim VAT_razem As String = ""
@@ -203,14 +203,14 @@ Partial Public Class Zamowienia_Szczegoly
 
         ' With no header row the totals stay empty, and the column headers show just Netto, VAT
         ' and Brutto.
-        If (GridView_Zamowienia_Naglowek.Rows.Count > 0) Then
-            TextBox_Opis.Text = CType(GridView_Zamowienia_Naglowek.Rows(0).Item("Trn_Opis"), String)
-            TextBox_Termin_Rezerwacji.Text = Format(GridView_Zamowienia_Naglowek.Rows(0).Item("TrN_DataWys"), "yyyy-MM-dd")
+        If (Zamowienie_Naglowek.Rows.Count > 0) Then
+            TextBox_Opis.Text = CType(Zamowienie_Naglowek.Rows(0).Item("Trn_Opis"), String)
+            TextBox_Termin_Rezerwacji.Text = Format(Zamowienie_Naglowek.Rows(0).Item("TrN_DataWys"), "yyyy-MM-dd")
 
             ' The header total is appended to the column name, for example "Netto razem: 150.00".
-            Netto_razem = "razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("Netto")
-            VAT_razem = "razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("VAT")
-            Brutto_razem = "razem: " & GridView_Zamowienia_Naglowek.Rows(0).Item("Brutto")
+            Netto_razem = "razem: " & Zamowienie_Naglowek.Rows(0).Item("Netto")
+            VAT_razem = "razem: " & Zamowienie_Naglowek.Rows(0).Item("VAT")
+            Brutto_razem = "razem: " & Zamowienie_Naglowek.Rows(0).Item("Brutto")
 
         End If
 
@@ -220,18 +220,18 @@ Partial Public Class Zamowienia_Szczegoly
         ' previewed.
         If (Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Kasowanie") <> True) And (Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Podglad") <> True) Then
 
-            Dim field_Czy_roboczy = New ButtonField()
-            field_Czy_roboczy.ButtonType = ButtonType.Button
-            field_Czy_roboczy.ItemStyle.Width = 20
-            field_Czy_roboczy.Text = "E"
-            field_Czy_roboczy.CommandName = "E"
-            GridView_Zamowienia_Szczegoly.Columns.Add(field_Czy_roboczy)
+            Dim field_Edycja = New ButtonField()
+            field_Edycja.ButtonType = ButtonType.Button
+            field_Edycja.ItemStyle.Width = 20
+            field_Edycja.Text = "E"
+            field_Edycja.CommandName = "E"
+            GridView_Zamowienia_Szczegoly.Columns.Add(field_Edycja)
             GridView_Zamowienia_Szczegoly.Columns(GridView_Zamowienia_Szczegoly.Columns.Count - 1).ItemStyle.HorizontalAlign = HorizontalAlign.Center
             GridView_Zamowienia_Szczegoly.Columns(GridView_Zamowienia_Szczegoly.Columns.Count - 1).ItemStyle.Width = 20
 
         End If
 
-        For Each col As DataColumn In GridView_Zamowienia_Pozycje.Columns
+        For Each col As DataColumn In Zamowienie_Pozycje.Columns
 
             ' Boolean columns are shown as checkboxes. All other columns are bound as text, with
             ' sorting on the column name.
@@ -273,12 +273,12 @@ Partial Public Class Zamowienia_Szczegoly
 
         If (Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Kasowanie") <> True) And (Session(Session.SessionID.ToString + "Zamowienia_Szczegoly_Podglad") <> True) Then
 
-            Dim field_Uwagi = New ButtonField()
-            field_Uwagi.ButtonType = ButtonType.Button
-            field_Uwagi.ItemStyle.Width = 20
-            field_Uwagi.Text = "U"
-            field_Uwagi.CommandName = "U"
-            GridView_Zamowienia_Szczegoly.Columns.Add(field_Uwagi)
+            Dim field_Usun = New ButtonField()
+            field_Usun.ButtonType = ButtonType.Button
+            field_Usun.ItemStyle.Width = 20
+            field_Usun.Text = "U"
+            field_Usun.CommandName = "U"
+            GridView_Zamowienia_Szczegoly.Columns.Add(field_Usun)
             GridView_Zamowienia_Szczegoly.Columns(GridView_Zamowienia_Szczegoly.Columns.Count - 1).ItemStyle.HorizontalAlign = HorizontalAlign.Center
             GridView_Zamowienia_Szczegoly.Columns(GridView_Zamowienia_Szczegoly.Columns.Count - 1).ItemStyle.Width = 20
 
@@ -286,7 +286,7 @@ Partial Public Class Zamowienia_Szczegoly
 
         GridView_Zamowienia_Szczegoly.AutoGenerateColumns = False
 
-        GridView_Zamowienia_Szczegoly.DataSource = GridView_Zamowienia_Pozycje
+        GridView_Zamowienia_Szczegoly.DataSource = Zamowienie_Pozycje
 
         GridView_Zamowienia_Szczegoly.DataBind()
 

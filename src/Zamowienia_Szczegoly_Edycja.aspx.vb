@@ -8,7 +8,7 @@ Public Class Zamowienia_Szczegoly_Edycja
         Dim Button_Cennik As Button
         Dim Button_Rozliczenia As Button
         Dim Button_Powrot As Button
-        Dim Label As Label
+        Dim Label_Sciezka2 As Label
 
         ' A missing user ID compares equal to 0, so a session without a login is sent to the login
         ' page. Redirect ends the request at this point.
@@ -39,16 +39,16 @@ Public Class Zamowienia_Szczegoly_Edycja
         ' The line is read from the database only while this flag is set. Clearing it keeps later
         ' postbacks from overwriting the user's edits.
         If Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Edycja_Load") = True Then
-            Label = Master.FindControl("Label_Sciezka2")
-            Label.Text = "Zamówienie » Szczegóły » Edycja pozycji"
+            Label_Sciezka2 = Master.FindControl("Label_Sciezka2")
+            Label_Sciezka2.Text = "Zamówienie » Szczegóły » Edycja pozycji"
             Label1.Text = Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Edycja_Numer_Zamowienia")
-            wczytaj_zamowienie(Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Zamowienie_ID"))
+            wczytaj_pozycje(Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Zamowienie_ID"))
 
             Session(Session.SessionID.ToString & "Zamowienia_Szczegoly_Edycja_Load") = False
         End If
     End Sub
 
-    Private Sub wczytaj_zamowienie(ByVal numer_zamowienia As String)
+    Private Sub wczytaj_pozycje(ByVal ID_pozycji As String)
 
         Dim Tabela As DataTable
         Dim kolumny, tabele, where As String
@@ -75,7 +75,7 @@ Public Class Zamowienia_Szczegoly_Edycja
 
         ' The parameter is matched against TrE_TrEID. Quotes are doubled because the value is
         ' spliced into the SQL text.
-        where = "   TrE_TrEID = '" & Replace(numer_zamowienia, "'", "''") & "'"
+        where = "   TrE_TrEID = '" & Replace(ID_pozycji, "'", "''") & "'"
 
 
         Tabela = Tabela_Select_local(kolumny, tabele, where, "", "Firma")
