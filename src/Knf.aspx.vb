@@ -116,7 +116,7 @@ Public Class Knf
             RadioButtonList1.SelectedIndex = Session(Session.SessionID.ToString & "Knf_Typ_Usera")
 
             Dim txt_param1 As String = " (case when ParamT_1 = 3 then 'Administrator' when ParamT_1 = 2 then 'Handlowiec' else 'Użytkownik' end ) as Typ, "
-            Dim a As String = IIf(Session(Session.SessionID.ToString & "OSO_Archiwalny"), "Param_1 as [Arch],", "") & txt_param1 & " Operator as [Użytkownik], ParamT_4 as  [Imię i nazwisko], ParamT_5 as [Kod - Optima], ParamT_2 as [Email], ParamT_3 as [Telefon], Param_5 as [Wys.email],  ID as [ID]"
+            Dim kolumny As String = IIf(Session(Session.SessionID.ToString & "OSO_Archiwalny"), "Param_1 as [Arch],", "") & txt_param1 & " Operator as [Użytkownik], ParamT_4 as  [Imię i nazwisko], ParamT_5 as [Kod - Optima], ParamT_2 as [Email], ParamT_3 as [Telefon], Param_5 as [Wys.email],  ID as [ID]"
             CheckBox1.Checked = Session(Session.SessionID.ToString & "OSO_Archiwalny")
             Dim sort_kolumna = ""
             If Not IsNothing(Session(Session.SessionID.ToString & "Knf_SORT")) Then
@@ -129,7 +129,7 @@ Public Class Knf
                 End If
             End If
 
-            Dim dt_KNF = Tabela_Select_local(a, "JK_Operatorzy", IIf(Session(Session.SessionID.ToString & "OSO_Archiwalny"), "", "Param_1=0 and ") & " ParamT_1 = " & 3 - Session(Session.SessionID.ToString & "Knf_Typ_Usera"), (sort_kolumna & " " & sort_kierunek).Trim, "WWW")
+            Dim dt_KNF = Tabela_Select_local(kolumny, "JK_Operatorzy", IIf(Session(Session.SessionID.ToString & "OSO_Archiwalny"), "", "Param_1=0 and ") & " ParamT_1 = " & 3 - Session(Session.SessionID.ToString & "Knf_Typ_Usera"), (sort_kolumna & " " & sort_kierunek).Trim, "WWW")
 
             If Session(Session.SessionID.ToString & "Button_Handlowiec") Then
 
@@ -325,10 +325,10 @@ Public Class Knf
 
         Dim Zdjecia As New DirectoryInfo(My.Request.PhysicalApplicationPath & "Zdjecia\")
 
-        Dim arrFilesPNG As FileInfo() = Zdjecia.GetFiles()
+        Dim Pliki As FileInfo() = Zdjecia.GetFiles()
 
         Dim objFile As FileInfo
-        For Each objFile In arrFilesPNG
+        For Each objFile In Pliki
             File.Delete(objFile.FullName)
         Next
 

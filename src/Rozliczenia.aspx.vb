@@ -27,26 +27,26 @@ Public Class Rozliczenia
             If Session(Session.SessionID.ToString + "Button_Handlowiec") And Not (Session(Session.SessionID.ToString + "Button_KNF")) Then
                 Label1.Text = "   (pracujesz w trybie " & IIf(Session(Session.SessionID.ToString + "Użytkownik_Super_Handlowiec"), " SUPER ", "") & "HANDLOWCA)"
                 If IsNothing(Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj")) Then Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj") = ""
-                Dim Dane2 As New DataTable
+                Dim Dane_Kontrahenci As New DataTable
 
                 If Session(Session.SessionID.ToString + "Użytkownik_Super_Handlowiec") Then
                     If Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj").ToString.Trim <> "" Then
-                        Dane2 = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "   ('[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) like '%" & Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj").ToString.Trim.Replace("'", "''") & "%')", "", "FIRMA")
+                        Dane_Kontrahenci = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "   ('[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) like '%" & Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj").ToString.Trim.Replace("'", "''") & "%')", "", "FIRMA")
                     Else
-                        Dane2 = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "", "", "FIRMA")
+                        Dane_Kontrahenci = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "", "", "FIRMA")
 
                     End If
                 Else
                     If Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj").ToString.Trim <> "" Then
-                        Dane2 = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "(Knt_OpiekunTyp = 8) AND (Knt_OpiekunId = " & IIf(Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID").ToString.Trim = "", -1, Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID").ToString.Trim) & ") and ('[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) like '%" & Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj").ToString.Trim.Replace("'", "''") & "%')", "", "FIRMA")
+                        Dane_Kontrahenci = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "(Knt_OpiekunTyp = 8) AND (Knt_OpiekunId = " & IIf(Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID").ToString.Trim = "", -1, Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID").ToString.Trim) & ") and ('[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) like '%" & Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj").ToString.Trim.Replace("'", "''") & "%')", "", "FIRMA")
                     Else
-                        Dane2 = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "(Knt_OpiekunTyp = 8) AND (Knt_OpiekunId = " & IIf(Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID").ToString.Trim = "", -1, Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID").ToString.Trim) & ") ", "", "FIRMA")
+                        Dane_Kontrahenci = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "(Knt_OpiekunTyp = 8) AND (Knt_OpiekunId = " & IIf(Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID").ToString.Trim = "", -1, Session(Session.SessionID.ToString + "Użytkownik_Optima_OperatorID").ToString.Trim) & ") ", "", "FIRMA")
 
                     End If
                 End If
 
-                ListBox1.DataSource = Dane2
-                If (Dane2.Rows.Count > 5) Then
+                ListBox1.DataSource = Dane_Kontrahenci
+                If (Dane_Kontrahenci.Rows.Count > 5) Then
                     ListBox1.Rows = 10
                 Else
                     ListBox1.Rows = 5
@@ -61,8 +61,8 @@ Public Class Rozliczenia
                     ListBox1.SelectedIndex = 0
                     Session(Session.SessionID.ToString + "Aktualny_Klient_ID") = ListBox1.SelectedValue
                 End If
-                If Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj").ToString.Trim <> "" And Dane2.Rows.Count > 0 Then
-                    Session(Session.SessionID.ToString + "Aktualny_Klient_ID") = Dane2.Rows(0).Item("Knt_KntID")
+                If Session(Session.SessionID.ToString + "Rozliczenia_Aktualny_Klient_Szukaj").ToString.Trim <> "" And Dane_Kontrahenci.Rows.Count > 0 Then
+                    Session(Session.SessionID.ToString + "Aktualny_Klient_ID") = Dane_Kontrahenci.Rows(0).Item("Knt_KntID")
                 End If
                 ListBox1.SelectedValue = Session(Session.SessionID.ToString + "Aktualny_Klient_ID")
 
@@ -74,35 +74,35 @@ Public Class Rozliczenia
                 Panel_Handlowiec.Visible = False
             End If
 
-            Dim kwerenda1 As String
+            Dim kwerenda_select As String
 
-            kwerenda1 = ""
-            kwerenda1 &= "CASE WHEN BZd_NumerObcy <> '' THEN BZd_NumerObcy ELSE (CASE WHEN BZd_NumerPelny <> '' THEN BZd_NumerPelny ELSE BZd_Opis END) END as [dokument], "
-            kwerenda1 &= "CASE BZd_Rozliczono WHEN 0 THEN '-' WHEN 1 THEN (CASE WHEN BZd_KwotaRoz = 0 THEN 'N' ELSE 'C' END) WHEN 2 THEN 'R' ELSE '?' END  as [status],"
-            kwerenda1 &= "CONVERT(nvarchar(10), CDN.BnkZdarzenia.BZd_DataDok,120)  as [data dokumentu],"
-            kwerenda1 &= "CONVERT(nvarchar(10),  CASE WHEN YEAR(BZd_Termin) < 2100 THEN BZd_Termin ELSE NULL END ,120) as [termin], "
-            kwerenda1 &= "CDN.BnkZdarzenia.BZd_KwotaSys as [kwota PLN], "
+            kwerenda_select = ""
+            kwerenda_select &= "CASE WHEN BZd_NumerObcy <> '' THEN BZd_NumerObcy ELSE (CASE WHEN BZd_NumerPelny <> '' THEN BZd_NumerPelny ELSE BZd_Opis END) END as [dokument], "
+            kwerenda_select &= "CASE BZd_Rozliczono WHEN 0 THEN '-' WHEN 1 THEN (CASE WHEN BZd_KwotaRoz = 0 THEN 'N' ELSE 'C' END) WHEN 2 THEN 'R' ELSE '?' END  as [status],"
+            kwerenda_select &= "CONVERT(nvarchar(10), CDN.BnkZdarzenia.BZd_DataDok,120)  as [data dokumentu],"
+            kwerenda_select &= "CONVERT(nvarchar(10),  CASE WHEN YEAR(BZd_Termin) < 2100 THEN BZd_Termin ELSE NULL END ,120) as [termin], "
+            kwerenda_select &= "CDN.BnkZdarzenia.BZd_KwotaSys as [kwota PLN], "
 
-            kwerenda1 &= "(CDN.BnkZdarzenia.BZd_KwotaSys "
-            kwerenda1 &= " - (CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN 1 THEN BZd_KwotaSys - BZd_KwotaRozSys ELSE 0 END END  "
-            kwerenda1 &= " + CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN - 1 THEN BZd_KwotaSys - BZd_KwotaRozSys ELSE 0 END END)) AS [rozliczono w PLN], "
+            kwerenda_select &= "(CDN.BnkZdarzenia.BZd_KwotaSys "
+            kwerenda_select &= " - (CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN 1 THEN BZd_KwotaSys - BZd_KwotaRozSys ELSE 0 END END  "
+            kwerenda_select &= " + CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN - 1 THEN BZd_KwotaSys - BZd_KwotaRozSys ELSE 0 END END)) AS [rozliczono w PLN], "
 
-            kwerenda1 &= "(CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN 1 THEN BZd_KwotaSys - BZd_KwotaRozSys ELSE 0 END END  "
-            kwerenda1 &= " + CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN - 1 THEN BZd_KwotaSys - BZd_KwotaRozSys ELSE 0 END END) AS [do rozliczenia w PLN], "
+            kwerenda_select &= "(CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN 1 THEN BZd_KwotaSys - BZd_KwotaRozSys ELSE 0 END END  "
+            kwerenda_select &= " + CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN - 1 THEN BZd_KwotaSys - BZd_KwotaRozSys ELSE 0 END END) AS [do rozliczenia w PLN], "
 
-            kwerenda1 &= "CASE WHEN BZd_Waluta <> '' THEN BZd_Waluta ELSE 'PLN' END as [waluta], "
-            kwerenda1 &= "CDN.BnkZdarzenia.BZd_Kwota as [kwota w walucie], "
+            kwerenda_select &= "CASE WHEN BZd_Waluta <> '' THEN BZd_Waluta ELSE 'PLN' END as [waluta], "
+            kwerenda_select &= "CDN.BnkZdarzenia.BZd_Kwota as [kwota w walucie], "
 
-            kwerenda1 &= "(CDN.BnkZdarzenia.BZd_Kwota "
-            kwerenda1 &= " - (CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN 1 THEN BZd_Kwota - BZd_KwotaRoz ELSE 0 END END "
-            kwerenda1 &= " + CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN - 1 THEN BZd_Kwota - BZd_KwotaRoz ELSE 0 END END)) as [rozliczono w walucie], "
+            kwerenda_select &= "(CDN.BnkZdarzenia.BZd_Kwota "
+            kwerenda_select &= " - (CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN 1 THEN BZd_Kwota - BZd_KwotaRoz ELSE 0 END END "
+            kwerenda_select &= " + CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN - 1 THEN BZd_Kwota - BZd_KwotaRoz ELSE 0 END END)) as [rozliczono w walucie], "
 
-            kwerenda1 &= "(CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN 1 THEN BZd_Kwota - BZd_KwotaRoz ELSE 0 END END "
-            kwerenda1 &= " + CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN - 1 THEN BZd_Kwota - BZd_KwotaRoz ELSE 0 END END) as [do rozliczenia w walucie] "
+            kwerenda_select &= "(CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN 1 THEN BZd_Kwota - BZd_KwotaRoz ELSE 0 END END "
+            kwerenda_select &= " + CASE BZd_Rozliczono WHEN 0 THEN NULL ELSE CASE BZd_Kierunek WHEN - 1 THEN BZd_Kwota - BZd_KwotaRoz ELSE 0 END END) as [do rozliczenia w walucie] "
 
-            Dim kwerenda2 As String = "CDN.BnkZdarzenia LEFT OUTER JOIN CDN.BnkRachunki ON CDN.BnkZdarzenia.BZd_BRaID = CDN.BnkRachunki.BRa_BRaID LEFT OUTER JOIN CDN.PodmiotyView ON CDN.BnkZdarzenia.BZd_PodmiotID = CDN.PodmiotyView.Pod_PodId AND  CDN.BnkZdarzenia.BZd_PodmiotTyp = CDN.PodmiotyView.Pod_PodmiotTyp"
+            Dim kwerenda_from As String = "CDN.BnkZdarzenia LEFT OUTER JOIN CDN.BnkRachunki ON CDN.BnkZdarzenia.BZd_BRaID = CDN.BnkRachunki.BRa_BRaID LEFT OUTER JOIN CDN.PodmiotyView ON CDN.BnkZdarzenia.BZd_PodmiotID = CDN.PodmiotyView.Pod_PodId AND  CDN.BnkZdarzenia.BZd_PodmiotTyp = CDN.PodmiotyView.Pod_PodmiotTyp"
 
-            Dim kwerenda3 As String = ""
+            Dim kwerenda_where As String = ""
 
             Dim kwerenda_order As String = ""
             If Not IsNothing(Session(Session.SessionID.ToString + "Rozliczenia_SORT")) Then kwerenda_order = Session(Session.SessionID.ToString + "Rozliczenia_SORT")
@@ -113,7 +113,7 @@ Public Class Rozliczenia
             If IsNothing(Session(Session.SessionID.ToString + "Rozliczenia_Rozliczone")) Then Session(Session.SessionID.ToString + "Rozliczenia_Rozliczone") = False
             CheckBox1.Checked = Session(Session.SessionID.ToString + "Rozliczenia_Rozliczone")
 
-            Dim Dane_Rozliczenia As DataTable = Tabela_Select_local(kwerenda1, kwerenda2, kwerenda3 & IIf(Not kwerenda3.Trim = "", " AND ", "") & IIf(Session(Session.SessionID.ToString + "Rozliczenia_Rozliczone"), "", " (CDN.BnkZdarzenia.BZd_Rozliczono <> 2) AND ") & " (CDN.BnkZdarzenia.BZd_Rozliczono <> 0) AND " & "(CDN.PodmiotyView.Pod_PodID = '" & Replace(CStr(Session(Session.SessionID.ToString + "Aktualny_Klient_ID")), "'", "''") & "')", kwerenda_order.Trim, "Firma")
+            Dim Dane_Rozliczenia As DataTable = Tabela_Select_local(kwerenda_select, kwerenda_from, kwerenda_where & IIf(Not kwerenda_where.Trim = "", " AND ", "") & IIf(Session(Session.SessionID.ToString + "Rozliczenia_Rozliczone"), "", " (CDN.BnkZdarzenia.BZd_Rozliczono <> 2) AND ") & " (CDN.BnkZdarzenia.BZd_Rozliczono <> 0) AND " & "(CDN.PodmiotyView.Pod_PodID = '" & Replace(CStr(Session(Session.SessionID.ToString + "Aktualny_Klient_ID")), "'", "''") & "')", kwerenda_order.Trim, "Firma")
 
             For Each column As DataColumn In Dane_Rozliczenia.Columns
                 If column.DataType.Name = "Boolean" Then
