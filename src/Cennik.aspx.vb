@@ -39,8 +39,6 @@ Public Class Cennik
                 Dim dt_Kontrahenci As New DataTable
                 If Session(Session.SessionID.ToString + "Użytkownik_Super_Handlowiec") Then
 
-                    Dim Pom_Kontrahent_ID As Integer = 0
-
                     If Not (Session(Session.SessionID.ToString + "Cennik_Aktualny_Klient_Szukaj").ToString.Trim = "") Then
                         dt_Kontrahenci = Tabela_Select_local("'[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) as [Nazwa], Knt_Kod, Knt_KntID ", "CDN.Kontrahenci", "('[' + Knt_Kod + '] ' + RTRIM(Knt_Nazwa1) + ' ' + RTRIM(Knt_Nazwa2) + ' ' + RTRIM(Knt_Nazwa3) like '%" + Session(Session.SessionID.ToString + "Cennik_Aktualny_Klient_Szukaj").ToString.Trim.Replace("'", "''") + "%')", "", "FIRMA")
                     Else

@@ -64,7 +64,6 @@ Partial Public Class Logowanie
             ' Reset before the lookup so a blocked flag from an earlier attempt in this session
             ' does not survive if the lookup throws.
             Session(Session.SessionID.ToString & "_Użytkownik_Zablokowany") = False
-            Dim Opis As Object = Nothing
 
             'ODCZYTUJĘ DANE UŻYTKOWNIKA
             Dim vDtUser As DataTable = Tabela_Select_local("*", "JK_Operatorzy", "Aplikacja='JK_WWW_Rezerwacje' and Operator='" & TextBox_USER_Logowanie.Text.ToUpper.Replace("'", "''") & "'", "", "WWW")

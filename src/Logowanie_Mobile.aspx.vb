@@ -54,7 +54,6 @@ Public Class Logowanie_Mobile
 
             Session(Session.SessionID.ToString() + "_Użytkownik_Zablokowany") = False
 
-            Dim ip As Object = Nothing
             Dim _dt As DataTable
 
             _dt = Tabela_Select_local("*", "JK_Operatorzy", "Aplikacja='JK_WWW_Rezerwacje' and Operator='" & TextBox_USER_Logowanie.Text.ToUpper.Replace("'", "''") & "'", "", "WWW")
@@ -79,7 +78,6 @@ Public Class Logowanie_Mobile
                     Next
                 End If
             Catch ex As Exception
-                ip = 0
             End Try
 
             'sprawdź czy użytkowni nie jest zablokowany
